@@ -5,7 +5,7 @@ Imports System.Net
 Partial Public Class Frmmain
     Inherits System.Windows.Forms.Form
 
-    Private Sub CmdStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdStart.Click
         TxtStatus.Text = ""
         TxtStatus1.Text = ""
         TxtStatus2.Text = ""
@@ -95,11 +95,11 @@ Partial Public Class Frmmain
 
     End Sub
 
-    Private Sub CmdExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdExit.Click
         Debug_log("Exit button pressed")
         Einde()
     End Sub
-    Private Sub CmdSearchCom_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdSearchCom_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdSearchCom.Click
         CmdSearchCom.Enabled = False
         Debug_log("Search Comports button pressed")
         System.Threading.Thread.Sleep(500)
@@ -349,6 +349,8 @@ Partial Public Class Frmmain
                     B_readSubm = False
                 End If
             End If
+
+            If B_Connect = True And B_readReseller = True Then Read_Reseller()
         End If
     End Sub
     Private Sub Send_settings()
@@ -454,7 +456,7 @@ read_ip:
     End Sub
 
 
-    Private Sub TabControl1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TabControl1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TabControl1.Click
         ' Tab 5 is E2 flashing and tab 6 original flashing. Leaving either disables both group
         ' boxes and resets the caption.
         If TabControl1.SelectedIndex = 5 Then
@@ -478,13 +480,13 @@ read_ip:
         End If
 
     End Sub
-    Private Sub CmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdSave.Click
         Debug_log("Save button pressed")
         Check_settings()
         Save_settings()
     End Sub
 
-    Private Sub CmdMac_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdMac_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdMac.Click
         Debug_log("Write MAC button pressed")
         TxtSerial.Text = ""
         ' The flag makes setText parse the reply. Other boxes get readenv, whose reply the
@@ -496,7 +498,7 @@ read_ip:
             Serial_Write("readenv" + Chr(10))
         End If
     End Sub
-    Private Sub CmdReadip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdReadip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdReadip.Click
         GroupBox8.Enabled = False
         Me.Cursor = Cursors.WaitCursor
         Check_settings()
@@ -522,7 +524,7 @@ read_ip:
         GroupBox8.Enabled = True
     End Sub
 
-    Private Sub CmdReadGate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdReadGate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdReadGate.Click
         GroupBox8.Enabled = False
         Me.Cursor = Cursors.WaitCursor
         Check_settings()
@@ -539,7 +541,7 @@ read_ip:
         GroupBox8.Enabled = True
     End Sub
 
-    Private Sub CmdReadServer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdReadServer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdReadServer.Click
         GroupBox8.Enabled = False
         Me.Cursor = Cursors.WaitCursor
         Check_settings()
@@ -561,7 +563,7 @@ read_ip:
         Me.Cursor = Cursors.Default
         GroupBox8.Enabled = True
     End Sub
-    Private Sub CmdReadSubm_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdReadSubm_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdReadSubm.Click
         GroupBox8.Enabled = False
         Me.Cursor = Cursors.WaitCursor
         Check_settings()
@@ -578,7 +580,7 @@ read_ip:
         GroupBox8.Enabled = True
     End Sub
 
-    Private Sub CmdReadMac_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdReadMac_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdReadMac.Click
         GroupBox8.Enabled = False
         Me.Cursor = Cursors.WaitCursor
         Check_settings()
@@ -599,7 +601,7 @@ read_ip:
         Me.Cursor = Cursors.Default
         GroupBox8.Enabled = True
     End Sub
-    Private Sub CmdAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdAll.Click
         Check_settings()
         If B_settings_NOK = True Then
             Debug_log("Settings NOK !!!")

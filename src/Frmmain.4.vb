@@ -20,7 +20,7 @@ Partial Public Class Frmmain
     Dim B_Timeout As Boolean
     Dim bootargs_Chk(), image() As Byte
     Dim CRC32 As String
-    Const n = vbCrLf
+
     '--------------------------------------------------------------------'
     'Procedure hier under word uitgevoerd na de ontvangst van een OACK'
     Private Sub Bevestig()

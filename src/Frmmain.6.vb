@@ -507,4 +507,231 @@ transfer_end:
             Debug.Print("Close listenTrace1")
         End If
     End Sub
+    ''' <summary>
+    ''' The same transfer as Bevestig_E2flash, for the original image named in TxtFullO1, reporting
+    ''' through Label25 and percent6.
+    ''' </summary>
+    Private Sub Bevestig_Orgflash()
+
+        If Label25.InvokeRequired Then
+            Dim DBO As New DelegateTrace6(AddressOf Label25_Trace)
+            Label25.Invoke(DBO, percent6)
+        Else
+
+            Dim blockarray(3) As Byte
+            Dim testblock As Integer = 1
+            Dim blocknr As Long = 1
+            Dim L_Transfer As Integer = 512 '1 - 65464
+            Dim sblockcnt As Integer = 10
+            Dim totalbytesrec As Integer = 0
+            Dim hexb As String
+            Dim remotetInp As String = Trim(TxtIp.Text)
+            Dim ipeTinput As New IPEndPoint(IPAddress.Parse(remotetInp), SrcP)
+
+            Debug.Print("Sourceport: " & Str(SrcP))
+
+            If (L_Blksize <> L_Transfer) And (L_Blksize <> 0) Then
+                L_Transfer = L_Blksize
+            End If
+
+            Dim dataReceived(L_Transfer - 1 + 4) As Byte
+            Dim data_tosend(L_Transfer - 1) As Byte
+            Dim ACK(3) As Byte
+
+            Dim fsQ As New FileStream(TxtFullO1.Text, FileMode.Open)
+            Dim filereader As New BinaryReader(fsQ)
+            data_tosend = filereader.ReadBytes(fsQ.Length)
+            filereader.Close()
+            fsQ.Dispose()
+
+            '***** Communicatie met Target
+            System.Threading.Thread.Sleep(200)
+            If Chk512.Checked = False Then
+
+                If L_Blksize <> 0 Then
+                    Dim blksize As String
+                    Dim TFTP_Option(1) As Byte
+
+                    blksize = Trim(Str(L_Blksize))
+                    If Len(blksize) = 4 Then
+                        Dim tbytes1(14) As Byte
+                        tbytes1(0) = &H0
+                        tbytes1(1) = &H6
+                        tbytes1(2) = Asc("b")
+                        tbytes1(3) = Asc("l")
+                        tbytes1(4) = Asc("k")
+                        tbytes1(5) = Asc("s")
+                        tbytes1(6) = Asc("i")
+                        tbytes1(7) = Asc("z")
+                        tbytes1(8) = Asc("e")
+                        tbytes1(9) = &H0
+                        tbytes1(10) = Asc(Mid(blksize, 1, 1))
+                        tbytes1(11) = Asc(Mid(blksize, 2, 1))
+                        tbytes1(12) = Asc(Mid(blksize, 3, 1))
+                        tbytes1(13) = Asc(Mid(blksize, 4, 1))
+
+                        tbytes1(14) = &H0
+                        TFTP_Option = tbytes1
+
+                    ElseIf Len(blksize) = 3 Then
+                        Dim tbytes1(13) As Byte
+                        tbytes1(0) = &H0
+                        tbytes1(1) = &H6
+                        tbytes1(2) = Asc("b")
+                        tbytes1(3) = Asc("l")
+                        tbytes1(4) = Asc("k")
+                        tbytes1(5) = Asc("s")
+                        tbytes1(6) = Asc("i")
+                        tbytes1(7) = Asc("z")
+                        tbytes1(8) = Asc("e")
+                        tbytes1(9) = &H0
+                        tbytes1(10) = Asc(Mid(blksize, 1, 1))
+                        tbytes1(11) = Asc(Mid(blksize, 2, 1))
+                        tbytes1(12) = Asc(Mid(blksize, 3, 1))
+
+                        tbytes1(13) = &H0
+                        TFTP_Option = tbytes1
+
+                    End If
+
+                    listenerTrace1.SendTo(TFTP_Option, 0, TFTP_Option.Length, SocketFlags.None, ipeTinput)
+
+                End If
+
+            Else
+                L_Transfer = 512
+            End If
+
+            filesize = New FileInfo(TxtFullO1.Text).Length
+            Debug.Print("Filesize: " & Str(filesize) & " - crc32: " & GetCRC32(TxtFullO1.Text))
+            If (filesize) < (L_Transfer + 1) Then
+
+                Dim fsO As New FileStream(TxtFullO1.Text, FileMode.Open)
+                Dim filereaderG As New BinaryReader(fsO)
+                dataReceived = filereaderG.ReadBytes(fsO.Length)
+                filereaderG.Close()
+                fsO.Dispose()
+
+                ACK = New Byte(dataReceived.Length + 3) {}
+                ACK(0) = 0
+                ACK(1) = 3
+                ACK(2) = 0
+                ACK(3) = testblock
+
+                For i As Integer = 0 To dataReceived.Length - 1
+                    ACK(i + 4) = dataReceived(i)
+                Next
+
+                listenerTrace1.SendTo(ACK, 0, ACK.Length, SocketFlags.None, ipeTinput)
+            Else
+
+                blocknr = filesize / L_Transfer
+                If blocknr < filesize / L_Transfer Then
+                    blocknr += 1
+                End If
+                percent6 = 0
+                Dim bl_block_list(blocknr) As Boolean
+                Dim block_before As Long = 1
+
+                CRC32 = GetCRC32_bootarg(data_tosend)
+                Debug.Print("Memory CRC32: " & CRC32)
+
+                For testblock = 1 To blocknr
+                    percent6 = CInt(testblock / blocknr * 100)
+                    Label25.Text = Str(percent6) & " % - " & Str(testblock) & "/" & Str(blocknr) & " - Sourceport: " & Str(SrcP)
+                    If testblock = (blocknr) Then
+                        Dim lastbytes As Integer
+                        lastbytes = data_tosend.Length - ((testblock - 1) * L_Transfer)
+                        dataReceived = New Byte(lastbytes + 3) {}
+                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, dataReceived, 4, lastbytes)
+                        Debug.Print("Lastbytes: " & Str(lastbytes))
+                    Else
+                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, dataReceived, 4, L_Transfer)
+                    End If
+
+                    '*********** Number to Byte ************
+                    'https://www.codeproject.com/Tips/304039/Convert-Integer-to-Byte
+
+                    hexb = Hex(testblock).ToString.PadLeft(4, "0")
+                    dataReceived(0) = &H0
+                    dataReceived(1) = &H3
+                    dataReceived(2) = Int("&h" & Mid(hexb, 1, 2))
+                    dataReceived(3) = Int("&h" & Mid(hexb, 3, 2))
+
+                    '*********** einde Number to Byte *******************
+resend_block:
+                    listenerTrace1.SendTo(dataReceived, 0, dataReceived.Length, SocketFlags.None, ipeTinput)
+                    Dim start_time = Now
+
+                    B_Timeout = False
+                    While Oacknr <> testblock
+                        My.Application.DoEvents()
+                        Dim ET As TimeSpan = Now.Subtract(start_time)
+                        ' Each wait restarts at the latest send, as in the bootfile transfer.
+                        If CDbl(ET.TotalSeconds.ToString) > 65 Then
+                            B_Timeout = True
+                        End If
+                        If (b_send = False) Or (B_Timeout = True) Then
+                            GoTo transfer_end
+                        End If
+                        If Oacknr = block_before Then
+
+                            If Oacknr < blocknr Then
+                                If bl_block_list(Oacknr) = False Then
+                                    bl_block_list(Oacknr) = True
+                                Else
+                                    Debug.Print("Don't Send Block " & Str(testblock) & " again because was already sent")
+                                    GoTo continue_loop
+                                End If
+
+                            End If
+
+                            totalbytesrec += 1
+
+                            If totalbytesrec > 5 Then
+                                GoTo transfer_end
+                            End If
+
+                            Debug.Print("Send Block Again " & Str(testblock) & " size: " & Str(testblock * L_Transfer) & "/" & Str(filesize) & " - Sourceport: " & Str(SrcP))
+
+                            GoTo resend_block
+
+                        End If
+                    End While
+continue_loop:
+                    block_before = testblock
+                    totalbytesrec = 0
+                    Oacknr = 0
+
+
+                Next
+
+                ' The same end rule as above applies: an empty block blocknr + 1 follows a full
+                ' last block.
+                If dataReceived.Length = L_Transfer + 4 Then
+                    hexb = Hex(testblock).ToString.PadLeft(4, "0")
+                    blockarray(0) = &H0
+                    blockarray(1) = &H3
+                    blockarray(2) = Int("&h" & Mid(hexb, 1, 2))
+                    blockarray(3) = Int("&h" & Mid(hexb, 3, 2))
+
+                    listenerTrace1.SendTo(blockarray, 0, blockarray.Length, SocketFlags.None, ipeTinput)
+                    Debug.Print("Send ACK " & Str(testblock) & " - " & hexb)
+                    Debug.Print("Using Port: " & Str(SrcP))
+                Else
+                    hexb = Hex(testblock - 1).ToString.PadLeft(4, "0")
+                    Debug.Print("Send ACK " & Str(testblock - 1) & " - " & hexb)
+                    Debug.Print("Using Port: " & Str(SrcP))
+                End If
+
+transfer_end:
+                If B_Timeout = True Then
+                    Debug.Print("Time-out !!!")
+                End If
+                b_send = False
+                System.Threading.Thread.Sleep(200)
+            End If
+            Debug.Print("Close listenTrace1")
+        End If
+    End Sub
 End Class

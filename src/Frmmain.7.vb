@@ -27,7 +27,7 @@ Partial Public Class Frmmain
     Friend WithEvents TxtServerip As System.Windows.Forms.TextBox
     Friend WithEvents TxtGateway As System.Windows.Forms.TextBox
 
-    Private Sub CmdBootdesc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdBootdesc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdBootdesc.Click
         Dim bootdefault As String
 
         ' The Prompt() loops below call DoEvents, so clicks are still handled during a transfer.
@@ -419,7 +419,7 @@ CmdBootdesc_Click_exit:
         CmdSetBoottimeout.Enabled = True
     End Sub
 
-    Private Sub CmdBoot_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CmdBoot_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CmdBoot.Click
         CmdBoot.Enabled = False
         Debug_log("Boot button pressed")
         TxtSerial.Text = ""

@@ -10,7 +10,7 @@ Partial Public Class Frmmain
     Friend WithEvents CmdMaxiInstall As System.Windows.Forms.Button
     Friend WithEvents TxtStatus3 As System.Windows.Forms.RichTextBox
 
-    Private WithEvents Serial As SerialPort
+    Private WithEvents Serial As New SerialPort
     Private B_Connect As Boolean
     Private b_Connected As Boolean
     Private b_installing As Boolean
@@ -18,10 +18,10 @@ Partial Public Class Frmmain
     Private b_wait_ping As Boolean
     ''' <summary>
     ''' These are the step flags. Each block below runs only while its own flag is set, then clears
-    ''' it and sets the next one. Indexes 0 to 10 are used, so the array needs at least 11 entries.
+    ''' it and sets the next one. The exit paths clear indexes 0 to 20, so the array has 21 entries.
     ''' If a block's condition fails, every later step is skipped too.
     ''' </summary>
-    Private Stap() As Boolean
+    Private Stap(20) As Boolean
     ''' <summary>
     ''' n is shorthand for a newline in status messages.
     ''' </summary>
@@ -36,7 +36,7 @@ Partial Public Class Frmmain
     ''' sends each command, then polls until Prompt() reports that the console is ready for the next
     ''' one.
     ''' </summary>
-    Private Sub CmdMiniInstall_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdMiniInstall_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdMiniInstall.Click
         Dim x, i, y As Integer
         Dim output As MsgBoxResult
 
@@ -360,7 +360,7 @@ EndMiniInstall:
     ''' This uploads the flasher image to a4000000 by tftp or USB stick, checks its CRC and runs it
     ''' with bootm, which writes the maxi U-Boot.
     ''' </summary>
-    Private Sub CmdMaxiInstall_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CmdMaxiInstall_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdMaxiInstall.Click
         Dim x, i As Integer
         Dim startinstall As Date
         Dim path As String = "a4000000"

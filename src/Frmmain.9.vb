@@ -22,7 +22,7 @@ Partial Public Class Frmmain
   ''' it clears that flag and sets the next one. The DoEvents loops keep the form responsive while
   ''' the box answers.
   ''' </summary>
-  Private Sub CmdUrecover_Click(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub CmdUrecover_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CmdUrecover.Click
     b_ubootRecover = True
     b_wait_ping = False
     Screen_data_disable(False)
@@ -241,22 +241,22 @@ Error_end:
   ''' <summary>
   ''' One-shot timer: it disables itself and repaints the form once.
   ''' </summary>
-  Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Timer1.Tick
     Timer1.Enabled = False
     Me.Refresh()
   End Sub
 
-  Private Sub PictureBox1_Click(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub PictureBox1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles PictureBox1.Click
     'Opens my forum in your default browser
     Process.Start("http://www.recoveryforum.example/wbb2/index.php")
   End Sub
 
-  Private Sub PictureBox1_MouseHover(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub PictureBox1_MouseHover(ByVal sender As Object, ByVal e As EventArgs) Handles PictureBox1.MouseHover
     'When you hover your mouse over my logo, the cursor changes
     Cursor = Cursors.Hand
   End Sub
 
-  Private Sub PictureBox1_MouseLeave(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub PictureBox1_MouseLeave(ByVal sender As Object, ByVal e As EventArgs) Handles PictureBox1.MouseLeave
     'Changes cursor back to default when leaving logo
     Cursor = Cursors.Default
   End Sub
@@ -359,7 +359,7 @@ Error_end:
   ''' Sends line feeds before any serial data has arrived, so the boot can be stopped as early as
   ''' possible.
   ''' </summary>
-  Private Sub Timer4_Tick(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub Timer4_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Timer4.Tick
     If Serial.IsOpen Then
       Debug.Print("PRE_BOOTSTOP")
       Debug_log("Send stop before serial received")

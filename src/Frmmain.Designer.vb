@@ -1,5 +1,21 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class Frmmain
     Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
 
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.  
@@ -1854,4 +1870,60 @@ Partial Class Frmmain
         Me.ResumeLayout(False)
 
     End Sub
+    Friend WithEvents Label35 As System.Windows.Forms.Label
+    Friend WithEvents Label34 As System.Windows.Forms.Label
+    Friend WithEvents TxtATCport As System.Windows.Forms.TextBox
+    Friend WithEvents TxtATCip As System.Windows.Forms.TextBox
+    Friend WithEvents CmdSearchCom As System.Windows.Forms.Button
+    Friend WithEvents CmdExit As System.Windows.Forms.Button
+    Friend WithEvents CmbPort As System.Windows.Forms.ComboBox
+    Friend WithEvents CmdStart As System.Windows.Forms.Button
+    Friend WithEvents TabPage1 As System.Windows.Forms.TabPage
+    Friend WithEvents TxtStatus14 As System.Windows.Forms.RichTextBox
+    Friend WithEvents CmdAll As System.Windows.Forms.Button
+    Friend WithEvents PictureBox2 As System.Windows.Forms.PictureBox
+    Friend WithEvents TxtHelp As System.Windows.Forms.TextBox
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents CmdReadMac As System.Windows.Forms.Button
+    Friend WithEvents CmdReadSubm As System.Windows.Forms.Button
+    Friend WithEvents CmdReadServer As System.Windows.Forms.Button
+    Friend WithEvents CmdReadGate As System.Windows.Forms.Button
+    Friend WithEvents CmdReadip As System.Windows.Forms.Button
+    Friend WithEvents CmdMac As System.Windows.Forms.Button
+    Friend WithEvents CmdSave As System.Windows.Forms.Button
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents CmdSelRecoveryImage As System.Windows.Forms.TabPage
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents CmdInstall As System.Windows.Forms.Button
+    Friend WithEvents TabPage2 As System.Windows.Forms.TabPage
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents RdMini As System.Windows.Forms.RadioButton
+    Friend WithEvents RdOriginal As System.Windows.Forms.RadioButton
+    Friend WithEvents RdMaxi As System.Windows.Forms.RadioButton
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents TabPage3 As System.Windows.Forms.TabPage
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents TabPage4 As System.Windows.Forms.TabPage
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents TabPage5 As System.Windows.Forms.TabPage
+    Friend WithEvents Label18 As System.Windows.Forms.Label
+    Friend WithEvents Label36 As System.Windows.Forms.Label
+    Friend WithEvents CmdSetreseller As System.Windows.Forms.Button
+    Friend WithEvents Label32 As System.Windows.Forms.Label
+    Friend WithEvents CmbReseller As System.Windows.Forms.ComboBox
+    Friend WithEvents ChkManual As System.Windows.Forms.CheckBox
+    Friend WithEvents TxtLoader As System.Windows.Forms.TextBox
+    Friend WithEvents TxtReseller As System.Windows.Forms.TextBox
+    Friend WithEvents Label31 As System.Windows.Forms.Label
+    Friend WithEvents Label30 As System.Windows.Forms.Label
+    Friend WithEvents TxtStatus13 As System.Windows.Forms.RichTextBox
+    Friend WithEvents ImageList1 As System.Windows.Forms.ImageList
+    Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents Button2 As System.Windows.Forms.Button
 End Class
