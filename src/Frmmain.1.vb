@@ -114,7 +114,7 @@ Partial Public Class Frmmain
         If B_Pauze_log Then Exit Sub
         SyncLock logLock
             IO.File.AppendAllText(Application.StartupPath & Log_file, Now.ToString("yyyy-MM-dd HH:mm:ss") & " " & _
-                text.Replace(vbCr, "").Replace(vbLf, "") & vbCrLf)
+                text.Replace(vbCr, "").Replace(vbLf, " ") & vbCrLf)
         End SyncLock
     End Sub
 
@@ -146,15 +146,22 @@ Partial Public Class Frmmain
 
     ''' <summary>
     ''' Closes the connection so that CmdStart_Click can open it again. The receive thread closes the
-    ''' port or socket itself once B_Serial_open is cleared; a shut-down socket ends its blocking read.
+    ''' port or socket itself once B_Serial_open is cleared. Its read blocks until data comes: a
+    ''' shut-down socket ends it, and on the serial port a line feed makes the box answer.
     ''' </summary>
     Private Sub Disconnect()
         B_Serial_open = False
-        If B_atc1000 And client IsNot Nothing Then client.Client.Shutdown(SocketShutdown.Receive)
+        If Not B_atc1000 Then
+            Serial_Write(vbLf)
+        ElseIf client IsNot Nothing Then
+            client.Client.Shutdown(SocketShutdown.Receive)
+        End If
         ' The receive thread may be waiting in Invoke for this thread, so messages are pumped.
         Do While ThreadSerialReceive IsNot Nothing AndAlso ThreadSerialReceive.IsAlive
             Application.DoEvents()
         Loop
+        ' After the shut-down the socket may no longer count as connected, so the thread leaves it open.
+        If client IsNot Nothing Then client.Close()
         b_Connected = False
         Do While ThreadTrace IsNot Nothing AndAlso ThreadTrace.IsAlive
             Application.DoEvents()

@@ -250,6 +250,12 @@ Partial Public Class Frmmain
                     B_Connect = True
                     b_start_com = False
                     CmdRead.Enabled = True
+                    CmdAll.Enabled = True
+                    CmdReadip.Enabled = True
+                    CmdReadGate.Enabled = True
+                    CmdReadServer.Enabled = True
+                    CmdReadSubm.Enabled = True
+                    CmdReadMac.Enabled = True
                     Stap(0) = True
                     Start_TFTP()
                     GroupBox2.Enabled = True

@@ -98,10 +98,10 @@ Public Class SettingsTests
             Dim stopAt As DateTime = Now.AddSeconds(30)
             Do While window = "" And Now < stopAt
                 Threading.Thread.Sleep(500)
-                window = Shell("xdotool search --name ^Exit$").Trim()
+                window = Shell("xdotool search --onlyvisible --name ^Exit$").Trim()
             Loop
             Shell("xdotool mousemove --window " & window & " 10 10 click 1")
-            Assert.IsTrue(program.WaitForExit(20000), "the program did not end")
+            Assert.IsTrue(program.WaitForExit(20000), "the program did not end: " & window)
             StringAssert.Contains("ip=10.0.0.9", File.ReadAllText(ini))
             StringAssert.Contains("tftp512=False", File.ReadAllText(ini))
         Finally
