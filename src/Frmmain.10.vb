@@ -720,6 +720,255 @@ Flash_Org_exit:
 
     End Sub
 
+    ''' <summary>
+    ''' Recovery: the same step sequence as Flash_Org for the built-in recovery image fileUrecAT700,
+    ''' uploaded by TFTP (Bevestig_AT700 while b_recovery is set) or read from the USB stick.
+    ''' </summary>
+    Private Sub CmdInstall_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CmdInstall.Click
+        ' The original U-boot loads at a4000000, Maxi U-boot at a5000000.
+        Dim adres As String = If(b_AT700_org, "a4000000", "a5000000")
+
+        CmdInstall.Enabled = False
+        ChkUSBrecovery.Enabled = False
+        CmdBoot.Enabled = False
+        CmdReboot.Enabled = False
+        b_recovery = True
+        b_wait_ping = False
+        b_start_transfer = True
+
+        GroupBox1.Enabled = False
+        GroupBox3.Enabled = False
+        GroupBox5.Enabled = False
+        GroupBox6.Enabled = False
+        GroupBox7.Enabled = False
+        GroupBox8.Enabled = False
+        GroupBox10.Enabled = False
+        GroupBox14.Enabled = False
+        GroupBox17.Enabled = False
+        TxtStatus.Text = ""
+        TxtStatus.AppendText("Install Recovery image" & vbCrLf)
+
+        ' The USB stick needs no network, so the upload step is armed at once.
+        If ChkUSBrecovery.Checked Then
+            Stap(0) = False
+            Stap(1) = True
+        End If
+        If b_AT700_org Then b_wait_ping = True
+
+        If Not b_wait_ping And Stap(0) And b_Connected Then
+            TxtStatus.AppendText("Ping ServerIP ( " & TxtServerip.Text & " )...")
+            TxtSerial.Text = ""
+            Serial_Write("ping " + TxtServerip.Text & vbLf)
+            While Not Prompt()
+                Application.DoEvents()
+            End While
+            TxtStatus.AppendText(vbTab & "Done" & vbCrLf)
+            If Not TxtSerial.Text.Contains("is alive") Then
+                TxtStatus.AppendText("Ping to serverIP (PC) Failed !!!" & vbCrLf)
+                MsgBox("Ping to serverIP (PC) Failed !!!" & vbCrLf & vbCrLf & "Please check your network", MsgBoxStyle.Exclamation, Me.Text)
+                GoTo Recovery_exit
+            Else
+                b_wait_ping = True
+                TxtStatus.AppendText("Host is alive" & vbCrLf)
+            End If
+        End If
+
+        If b_wait_ping And Stap(0) And b_Connected Then
+            TxtSerial.Text = ""
+            TxtStatus.AppendText("Set IP-adress and serverIP...")
+            If Not b_AT700_org Then
+                Serial_Write("set serverip " & TxtServerip.Text & ";set gatewayip " & TxtGateway.Text & ";set ipaddr " & TxtIp.Text & ";set netmask 255.255.255.0" & vbLf)
+                Thread.Sleep(200)
+                While Not Prompt()
+                    Application.DoEvents()
+                End While
+                TxtSerial.Text = ""
+                Serial_Write("saveenv" & vbLf)
+                Thread.Sleep(100)
+            Else
+                Serial_Write("set serverip " & TxtServerip.Text & ";set ipaddr " & TxtIp.Text & vbLf)
+                Thread.Sleep(100)
+            End If
+            TxtStatus.AppendText(vbTab & "Done" & vbCrLf)
+            While Not Prompt()
+                Application.DoEvents()
+            End While
+            Stap(0) = False
+            Stap(1) = True
+        End If
+
+        'step1: Download recovery image
+        If Stap(1) And Prompt() And b_Connected Then
+            TxtStatus.AppendText("Uploading image...")
+            TxtSerial.Text = ""
+            b_installing = True
+            B_Pauze_log = True
+            If Not ChkUSBrecovery.Checked Then
+                Serial_Write("tftp " & adres & " urecoverAT_700.app" + vbLf)
+            Else
+                ' From the stick, the expected CRC is the local file's.
+                CRC32 = GetCRC32(fileUrecAT700)
+                Serial_Write("usb reset" + vbLf)
+                While Not Prompt()
+                    Application.DoEvents()
+                End While
+                Thread.Sleep(5000)
+                TxtSerial.Text = ""
+                Serial_Write("fatload usb 0:1 " & adres & " urecoverAT_700.app" + vbLf)
+            End If
+            While Not Prompt()
+                Application.DoEvents()
+            End While
+            B_Pauze_log = False
+            Stap(1) = False
+            Stap(2) = True
+            TxtStatus.AppendText(vbTab & vbTab & "Done" & vbCrLf)
+            If TxtSerial.Text.Contains("Unable to read") Then
+                MsgBox("Upload Failed !!!" & vbCrLf & vbCrLf & TxtSerial.Text, MsgBoxStyle.Exclamation, Me.Text)
+                GoTo Recovery_exit
+            End If
+        End If
+
+        'Step 2: check crc32
+        If Stap(2) And Prompt() And b_Connected Then
+            TxtStatus.AppendText("Check CRC...")
+            TxtSerial.Text = ""
+            crc = ""
+            Serial_Write("crc " & adres & " 1D00000" + vbLf)
+            While Not Prompt()
+                Application.DoEvents()
+            End While
+            Stap(2) = False
+            Stap(3) = True
+            TxtStatus.AppendText(vbTab & vbTab & "Done" & vbCrLf)
+        End If
+
+        If Stap(3) And (TxtSerial.Text.Contains("CRC32 for a5000000 ... a6cfffff") Or TxtSerial.Text.Contains("CRC32 for a4000000 ... a5cfffff")) And b_Connected Then
+            crc = Mid$(TxtSerial.Text, InStr(TxtSerial.Text, "==>") + 4, 8).ToUpper
+            Debug.Print("CRC: " + crc)
+            If crc = CRC32 Then
+                TxtStatus.AppendText("CRC check OK  ==> " & crc & n)
+            Else
+                TxtStatus.AppendText("CRC check Failed !!! " & crc & n)
+                MsgBox("CRC check Failed !!!", MsgBoxStyle.Exclamation, Me.Text)
+                GoTo Recovery_exit
+            End If
+            While Not Prompt()
+                Application.DoEvents()
+            End While
+            Stap(3) = False
+            Stap(4) = True
+        End If
+
+        'Step 3: Erase data
+        If Stap(4) And Prompt() And b_Connected Then
+            TxtStatus.AppendText("Erase data" + vbCrLf)
+            TxtSerial.Text = ""
+            Serial_Write("erase A0300000 A1FFFFFF" + vbLf)
+            While Not Prompt()
+                Application.DoEvents()
+                TxtStatus.AppendText(".")
+                Thread.Sleep(200)
+            End While
+            Stap(4) = False
+            Stap(5) = True
+            TxtStatus.AppendText("Done" + vbCrLf)
+        End If
+
+        'Step 4: copy flash
+        If Stap(5) And Prompt() And b_Connected Then
+            TxtStatus.AppendText("Write data" + vbCrLf)
+            TxtSerial.Text = ""
+            Serial_Write("cp.b " & adres & " A0300000 1d00000" + vbLf)
+            While Not Prompt()
+                Application.DoEvents()
+                TxtStatus.AppendText(".")
+                Thread.Sleep(200)
+            End While
+            Stap(5) = False
+            Stap(6) = True
+            TxtStatus.AppendText("Done" + vbCrLf)
+        End If
+
+        'Step 5 :check crc32
+        If Stap(6) And Prompt() And b_Connected Then
+            TxtStatus.AppendText("Check CRC...")
+            TxtSerial.Text = ""
+            crc = ""
+            Serial_Write("crc A0300000 1D00000" + vbLf)
+            While Not Prompt()
+                Application.DoEvents()
+            End While
+            Stap(6) = False
+            Stap(7) = True
+            TxtStatus.AppendText(vbTab & vbTab & "Done" & vbCrLf)
+        End If
+
+        If Stap(7) And TxtSerial.Text.Contains("CRC32 for a0300000 ... a1ffffff") And b_Connected Then
+            crc = Mid$(TxtSerial.Text, InStr(TxtSerial.Text, "==>") + 4, 8).ToUpper
+            If crc = CRC32 Then
+                TxtStatus.AppendText("CRC check OK  ==> " & crc & n)
+            Else
+                TxtStatus.AppendText("CRC check Failed !!!" & vbCrLf)
+                MsgBox("CRC check Failed !!!", MsgBoxStyle.Exclamation, Me.Text)
+            End If
+            While Not Prompt()
+                Application.DoEvents()
+            End While
+            Stap(7) = False
+            Stap(8) = True
+        End If
+
+        'step 7: set bootargs
+        If Stap(8) And Prompt() And b_Connected Then
+            Dim bootargs_0() As String = {"set bootdesc_0 '---flash---'", _
+                "set bootcmd_0 'run hwnfconf;run ipconf; run bootargs_0;bootm a0300000'", _
+                "set bootargs_0 'setenv bootargs console=ttyAS1,115200 root=/dev/mtdblock3 rootfstype=squashfs ip=$netcfg nwhwconf=$nwhwnet bigphysarea=4060 stmmaceth=msglvl:0,watchdog:4000,rxsize:16 loglevel=0'", _
+                "set default 0", "set menutimeout 2000", "saveenv"}
+            TxtStatus.AppendText("Set bootargs for Recovery..." & vbCrLf & vbCrLf)
+            For i As Integer = 0 To 5
+                TxtSerial.Text = ""
+                TxtStatus.AppendText(bootargs_0(i) & n)
+                Serial_Write(bootargs_0(i) + vbLf)
+                While Not Prompt()
+                    Application.DoEvents()
+                End While
+                Thread.Sleep(200)
+            Next
+            TxtStatus.AppendText(vbCrLf & "Recovery image installed" & vbCrLf)
+            Stap(8) = False
+            Stap(9) = True
+        End If
+
+        b_start_transfer = False
+        MsgBox("Recovery image installed." & vbCrLf & "Press the 'boot' button or power off - power on your AT700", MsgBoxStyle.Information, Me.Text)
+
+Recovery_exit:
+        CmdInstall.Enabled = True
+        ChkUSBrecovery.Enabled = True
+        CmdBoot.Enabled = True
+        CmdReboot.Enabled = True
+        GroupBox1.Enabled = True
+        GroupBox3.Enabled = True
+        GroupBox5.Enabled = True
+        GroupBox6.Enabled = True
+        GroupBox7.Enabled = True
+        GroupBox8.Enabled = True
+        GroupBox10.Enabled = True
+        GroupBox14.Enabled = True
+        GroupBox17.Enabled = True
+        B_Pauze_log = False
+        b_start_transfer = False
+        b_recovery = False
+        For i As Integer = 0 To 20
+            Stap(i) = False
+        Next
+        If B_Connect Then
+            b_wait_ping = False
+            Stap(0) = True
+        End If
+    End Sub
+
     Private Sub TxtMenuTimeout_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TxtMenuTimeout.KeyPress
         Dim KeyAscii As Integer = Asc(e.KeyChar)
         ' Accepts digits 0 to 9 (codes 48 to 57) and backspace (8). Any other key is swallowed.
@@ -738,6 +987,28 @@ Flash_Org_exit:
                             "- put the USB-stick in the front USB-port"
         Else
             Label27.Text = ""
+        End If
+    End Sub
+
+    Private Sub ChkUSBorg_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChkUSBorg.CheckedChanged
+        If ChkUSBorg.Checked Then
+            Label28.Text = "- format USB-stick as fat32" & vbCrLf & _
+                            "- copy ubootflasherOrg.app to USB" & vbCrLf & _
+                            "- remove all other USB-devices" & vbCrLf & _
+                            "- put the USB-stick in the front USB-port"
+        Else
+            Label28.Text = ""
+        End If
+    End Sub
+
+    Private Sub ChkUSBrecovery_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChkUSBrecovery.CheckedChanged
+        If ChkUSBrecovery.Checked Then
+            Label29.Text = "- format USB-stick as fat32" & vbCrLf & _
+                            "- copy urecoverAT_700.app to USB" & vbCrLf & _
+                            "- remove all other USB-devices" & vbCrLf & _
+                            "- put the USB-stick in the front USB-port"
+        Else
+            Label29.Text = ""
         End If
     End Sub
 

@@ -28,6 +28,7 @@ Partial Public Class Frmmain
         fileUrecAT700 = Application.StartupPath & "\urecoverAT_700.app"
         fileMaxi = Application.StartupPath & "\uflasherHDbox.app"
         fileUrecover = Application.StartupPath & "\ubootflasherOrg.app"
+        fileMini = Application.StartupPath & "\ubootflasherMini.app"
         ' Stap must have at least 11 entries.
         For I As Integer = 0 To 10 Step 1
             Stap(I) = False
@@ -463,23 +464,23 @@ read_ip:
 
 
     Private Sub TabControl1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TabControl1.Click
-        ' Tab 5 is E2 flashing and tab 6 original flashing. Leaving either disables both group
+        ' Tab 6 is E2 flashing and tab 7 original flashing. Leaving either disables both group
         ' boxes and resets the caption.
-        If TabControl1.SelectedIndex = 5 Then
+        If TabControl1.SelectedIndex = 6 Then
             CmdFullO.Text = "Flash E2"
             If B_Connect = True Then
                 GroupBox10.Enabled = True
             End If
         End If
 
-        If TabControl1.SelectedIndex = 6 Then
+        If TabControl1.SelectedIndex = 7 Then
             CmdFullO.Text = "Flash Orig."
             If B_Connect = True Then
                 GroupBox14.Enabled = True
             End If
         End If
 
-        If TabControl1.SelectedIndex <> 5 And TabControl1.SelectedIndex <> 6 Then
+        If TabControl1.SelectedIndex <> 6 And TabControl1.SelectedIndex <> 7 Then
             GroupBox10.Enabled = False
             GroupBox14.Enabled = False
             CmdFullO.Text = "Flash E2"

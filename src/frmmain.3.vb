@@ -221,7 +221,7 @@ Partial Public Class Frmmain
         If bestaat = False Then fouttekst = True
         If New System.IO.FileInfo(filenaam).Exists Then
             K = New System.IO.FileInfo(filenaam).Length
-            If K <> 33554432 Then fouttekst = True
+            If K <> 30408704 Then fouttekst = True
         End If
 
         If fouttekst = True Then Debug.Print("Filesize or CRC-check failed")
@@ -246,11 +246,12 @@ Partial Public Class Frmmain
                     If Not b_send AndAlso mes.Length > 23 Then
                         Dim po1 As String = Trim(Str(mes(20)))
                         Dim po2 As String = Trim(Str(mes(21)))
-                        Dim po3 As String = Hex(po1).ToString & Hex(po2).ToString
+                        ' Each byte is padded to two hex digits, e.g. bytes 8D 0B give "8D0B", port 36107.
+                        Dim po3 As String = Hex(po1).ToString.PadLeft(2, "0") & Hex(po2).ToString.PadLeft(2, "0")
                         SrcP = CInt("&h" & po3)
                         po1 = Trim(Str(mes(22)))
                         po2 = Trim(Str(mes(23)))
-                        po3 = Hex(po1).ToString & Hex(po2).ToString
+                        po3 = Hex(po1).ToString.PadLeft(2, "0") & Hex(po2).ToString.PadLeft(2, "0")
                         DstP = CInt("&h" & po3)
                     End If
                     Dim matches As String = ""

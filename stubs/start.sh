@@ -13,7 +13,7 @@ gcc -shared -fPIC -o stubs/ptyshim.so stubs/ptyshim.c -ldl || exit 1
 app=src/bin/Release/net48
 mkdir -p /tmp/boxstub-usb
 # Placeholders of the sizes the program checks; their CRC differs from the real files, and the program says so.
-for f in urecoverAT_700.app:30408704 uflasherHDbox.app:327680 ubootflasherOrg.app:589824; do
+for f in urecoverAT_700.app:30408704 uflasherHDbox.app:327680 ubootflasherOrg.app:589824 ubootflasherMini.app:65313; do
     [ -f "$app/${f%%:*}" ] || head -c "${f##*:}" /dev/urandom > "$app/${f%%:*}"
 done
 mono stubs/BoxStub/bin/Release/net48/BoxStub.exe "$port" /tmp/boxstub-usb "$mode" &

@@ -636,7 +636,8 @@ Module Program
                         total += dlen
                         last = wire
                         sock.SendTo(New Byte() {0, 4, buf(2), buf(3)}, peer)
-                        If count Mod 10 = 0 Then Out("#")
+                        ' A mark every 10 blocks, 65 marks a line, as U-Boot prints them.
+                        If count Mod 10 = 0 Then Out(If(count Mod 650 = 0, "#" & vbLf & vbTab & " ", "#"))
                         If dlen < blk Then
                             LastAddr = addr : LastLen = CInt(total)
                             Out(vbLf & "done" & vbLf & "Bytes transferred = " & total & " (" & total.ToString("x") & " hex)" & vbLf)

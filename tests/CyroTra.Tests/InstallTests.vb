@@ -1,0 +1,225 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+
+''' <summary>Jobs 13 and 19 to 23: the TFTP (or USB) installs against the stand-in box.</summary>
+<TestFixture, Apartment(Threading.ApartmentState.STA)>
+Public Class InstallTests
+
+    Private box As Box
+    Private form As CyroTra.Frmmain
+    Private Shared ReadOnly Images As String = Path.Combine(Path.GetTempPath(), "cyrotra-images")
+
+    ''' <summary>Random install files of the sizes the program checks, beside the program and in Images.</summary>
+    <OneTimeSetUp>
+    Public Sub MakeFiles()
+        Directory.CreateDirectory(Images)
+        Dim random As New Random(7)
+        For Each f As KeyValuePair(Of String, Integer) In New Dictionary(Of String, Integer) From {
+                {Side("ubootflasherMini.app"), 65313}, {Side("uflasherHDbox.app"), 327680}, {Side("ubootflasherOrg.app"), 589824},
+                {Side("urecoverAT_700.app"), 30408704}, {Path.Combine(Images, "e2.img"), 33292288}, {Path.Combine(Images, "orig.img"), 30408704}}
+            Dim data(f.Value - 1) As Byte
+            random.NextBytes(data)
+            File.WriteAllBytes(f.Key, data)
+        Next
+    End Sub
+
+    <TearDown>
+    Public Sub Close()
+        If form IsNot Nothing Then
+            Run(form, "Disconnect")
+            form.Dispose()
+            form = Nothing
+        End If
+        If box IsNot Nothing Then box.Dispose()
+        box = Nothing
+    End Sub
+
+    Private Function Ask(ByVal command As String) As String
+        form.TxtSerial.Text = ""
+        Run(form, "Serial_Write", command & vbLf)
+        Pump(Function() form.Prompt())
+        Return form.TxtSerial.Text
+    End Function
+
+    ''' <summary>The box's own CRC of a flash range, once it is back at its prompt.</summary>
+    Private Function FlashCrc(ByVal address As String, ByVal length As String) As String
+        If Not form.Prompt() Then
+            form.TxtSerial.Text = ""
+            Run(form, "Serial_Write", "reset" & vbLf)
+            Pump(Function() form.TxtSerial.Text.Contains("autoboot"))
+            Ask("")
+        End If
+        Dim reply As String = Ask("crc " & address & " " & length)
+        Return Mid(reply, InStr(reply, "==>") + 4, 8).ToUpper
+    End Function
+
+    Private Sub Connect(Optional ByVal mode As String = "maxi", Optional ByVal serial As Boolean = False)
+        box = New Box(mode, serial)
+        form = box.Connect()
+    End Sub
+
+    <Test>
+    Public Sub Recovery_flashes_the_builtin_image_over_TFTP()
+        Connect()
+        ShowTab(form, form.CmdSelRecoveryImage)
+        form.CmdInstall.PerformClick()
+        StringAssert.EndsWith("Recovery image installed" & vbLf, form.TxtStatus.Text.Replace(vbCr, ""))
+        StringAssert.Contains("CRC check OK", form.TxtStatus.Text)
+        Assert.AreEqual(form.GetCRC32(Side("urecoverAT_700.app")), FlashCrc("a0300000", "1d00000"))
+        StringAssert.Contains("bootcmd_0=run hwnfconf;run ipconf; run bootargs_0;bootm a0300000", Ask("printenv bootcmd_0"))
+    End Sub
+
+    <Test>
+    Public Sub Recovery_from_USB_stops_before_erasing_when_the_CRC_differs()
+        Connect()
+        File.WriteAllBytes(Path.Combine(box.Usb, "urecoverAT_700.app"), New Byte(30408703) {})
+        Ask("mw.l a4000000 12345678")
+        Ask("cp.b a4000000 a0300000 4")
+        Dim before As String = FlashCrc("a0300000", "1d00000")
+        form.ChkUSBrecovery.Checked = True
+        StringAssert.Contains("urecoverAT_700.app", form.Label29.Text)
+        ShowTab(form, form.CmdSelRecoveryImage)
+        form.CmdInstall.PerformClick()
+        StringAssert.Contains("CRC check Failed", form.TxtStatus.Text)
+        StringAssert.DoesNotContain("Erase", form.TxtStatus.Text)
+        Assert.AreEqual(before, FlashCrc("a0300000", "1d00000"))
+    End Sub
+
+    <Test>
+    Public Sub Mini_uboot_is_written_at_a0030000_and_set_active()
+        Connect()
+        ' The Mini tab opens once another job has run.
+        ShowTab(form, form.TabPage2)
+        form.CmdSetBoottimeout.PerformClick()
+        ShowTab(form, form.TabPage3)
+        form.CmdMiniInstall.PerformClick()
+        StringAssert.EndsWith("End installing Mini U-boot" & vbLf, form.TxtStatus2.Text.Replace(vbCr, ""))
+        StringAssert.Contains("CRC check OK", form.TxtStatus2.Text)
+        Assert.AreEqual(form.GetCRC32(Side("ubootflasherMini.app")), FlashCrc("a0030000", "ff21"))
+        StringAssert.Contains("bootcmd=bootm a0030000", Ask("printenv bootcmd"))
+        StringAssert.Contains("Protected 1 sectors", Ask("protect on a0030000 a003ffff"))
+    End Sub
+
+    <Test>
+    Public Sub An_upload_from_a_port_below_1024_is_restarted()
+        Connect()
+        ShowTab(form, form.TabPage2)
+        form.CmdSetBoottimeout.PerformClick()
+        ' TFTP requests from a privileged port, as some boxes send, keep coming while the upload runs.
+        Dim sending As Boolean = True
+        Dim sender As New Threading.Thread(Sub()
+                                               Using low As New UdpClient(New IPEndPoint(IPAddress.Loopback, 1000))
+                                                   Do While sending
+                                                       low.Send({0, 1, 120, 0, 111, 99, 116, 101, 116, 0}, 10, "127.0.0.1", 69)
+                                                       Threading.Thread.Sleep(5)
+                                                   Loop
+                                               End Using
+                                           End Sub)
+        sender.Start()
+        ShowTab(form, form.TabPage3)
+        form.CmdMiniInstall.PerformClick()
+        sending = False
+        sender.Join()
+        StringAssert.Contains("Restart upload, port number to low:  1000", form.TxtStatus.Text)
+        StringAssert.EndsWith("End installing Mini U-boot" & vbLf, form.TxtStatus2.Text.Replace(vbCr, ""))
+        Assert.AreEqual(form.GetCRC32(Side("ubootflasherMini.app")), FlashCrc("a0030000", "ff21"))
+    End Sub
+
+    <Test>
+    Public Sub TFTP_source_ports_are_read_whole()
+        Connect()
+        Using peer As New UdpClient(New IPEndPoint(IPAddress.Loopback, &H8D0B))
+            peer.Send({0, 4, 0, 0}, 4, "127.0.0.1", 69)
+        End Using
+        Pump(Function() CInt(Field(form, "SrcP")) = &H8D0B)
+        Assert.AreEqual(69, CInt(Field(form, "DstP")))
+    End Sub
+
+    <Test>
+    Public Sub Maxi_uboot_flasher_runs_from_RAM_in_512_byte_blocks()
+        Connect()
+        form.Chk512.Checked = True
+        ShowTab(form, form.TabPage4)
+        form.CmdMaxiInstall.PerformClick()
+        StringAssert.EndsWith("End installing Maxi U-boot" & vbLf, form.TxtStatus3.Text.Replace(vbCr, ""))
+        StringAssert.Contains("CRC check OK", form.TxtStatus3.Text)
+        StringAssert.Contains("/ 640 ", form.Label17.Text)
+        Assert.AreEqual(form.GetCRC32(Side("uflasherHDbox.app")), FlashCrc("a0000000", "50000"))
+    End Sub
+
+    <Test>
+    Public Sub Maxi_uboot_flasher_loads_from_the_USB_stick()
+        Connect()
+        File.Copy(Side("uflasherHDbox.app"), Path.Combine(box.Usb, "uflasherHDbox.app"))
+        form.ChkUSBmaxi.Checked = True
+        ShowTab(form, form.TabPage4)
+        form.CmdMaxiInstall.PerformClick()
+        StringAssert.Contains("CRC check OK", form.TxtStatus3.Text)
+        StringAssert.EndsWith("End installing Maxi U-boot" & vbLf, form.TxtStatus3.Text.Replace(vbCr, ""))
+        Assert.AreEqual(form.GetCRC32(Side("uflasherHDbox.app")), FlashCrc("a0000000", "50000"))
+    End Sub
+
+    <Test>
+    Public Sub Original_uboot_flasher_runs_on_the_original_uboot()
+        Connect("orig", serial:=True)
+        ShowTab(form, form.TabPage5)
+        form.CmdUrecover.PerformClick()
+        StringAssert.EndsWith("End installing Original U-boot 1.1.2" & vbLf, form.TxtStatus4.Text.Replace(vbCr, ""))
+        StringAssert.Contains("CRC check OK", form.TxtStatus4.Text)
+        Assert.AreEqual(form.GetCRC32(Side("ubootflasherOrg.app")), FlashCrc("a0000000", "90000"))
+    End Sub
+
+    Private Sub Flash(ByVal tab As Integer, ByVal image As String)
+        ShowTab(form, form.TabControl1.TabPages(tab))
+        Run(form, "TabControl1_Click", form.TabControl1, EventArgs.Empty)
+        If tab = 6 Then form.TxtFullO.Text = image Else form.TxtFullO1.Text = image
+        form.CmdFullO.PerformClick()
+    End Sub
+
+    <Test>
+    Public Sub E2_image_is_flashed_at_a0040000()
+        Connect()
+        Flash(6, Path.Combine(Images, "e2.img"))
+        StringAssert.Contains("CRC check OK", form.TxtStatus11.Text)
+        StringAssert.EndsWith("Done" & vbLf, form.TxtStatus11.Text.Replace(vbCr, ""))
+        StringAssert.Contains("Enigma2 Image installed.", Messages.Last())
+        Assert.AreEqual(form.GetCRC32(Path.Combine(Images, "e2.img")), FlashCrc("a0040000", "1fc0000"))
+        StringAssert.Contains("default=9", Ask("printenv default"))
+    End Sub
+
+    <Test>
+    Public Sub Original_image_is_flashed_at_a0300000()
+        Connect()
+        Flash(7, Path.Combine(Images, "orig.img"))
+        StringAssert.Contains("CRC check OK", form.TxtStatus12.Text)
+        StringAssert.Contains("Original Image installed.", Messages.Last())
+        Assert.AreEqual(form.GetCRC32(Path.Combine(Images, "orig.img")), FlashCrc("a0300000", "1d00000"))
+        StringAssert.Contains("default=0", Ask("printenv default"))
+    End Sub
+
+    <Test>
+    Public Sub Wrong_size_images_are_refused_before_anything_is_sent()
+        Connect()
+        Dim odd As String = Path.Combine(Images, "odd.img")
+        File.WriteAllBytes(odd, New Byte(1023) {})
+        Messages.Clear()
+        Flash(6, odd)
+        StringAssert.Contains("Wrong filesize !  Install aborted", form.TxtStatus11.Text)
+        Flash(7, odd)
+        StringAssert.Contains("Wrong filesize !  Install aborted", form.TxtStatus12.Text)
+        Assert.AreEqual("", form.TxtSerial.Text)
+        Assert.AreEqual(2, Messages.Where(Function(m) m.Contains("wrong filesize")).Count())
+    End Sub
+
+    <Test>
+    Public Sub Maxi_file_with_another_CRC_only_warns_once()
+        form = Start()
+        Assert.IsFalse(form.Check_Maxi_file(Side("uflasherHDbox.app")))
+        Assert.IsFalse(form.Check_Maxi_file(Side("uflasherHDbox.app")))
+        Assert.AreEqual(1, Messages.Count)
+        StringAssert.Contains("file change detected", Messages(0))
+        Assert.IsTrue(form.Check_Maxi_file(Side("ubootflasherOrg.app")))
+    End Sub
+
+End Class
