@@ -450,4 +450,40 @@ CmdBootdesc_Click_exit:
         CmdReboot.Enabled = True
     End Sub
 
+    ''' <summary>
+    ''' Custom makes "Set Defaults" send the custom bootargs file, which "Edit Custom" opens.
+    ''' </summary>
+    Private Sub ChkCustom_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChkCustom.CheckedChanged
+        CmdCustom.Enabled = ChkCustom.Checked
+    End Sub
+
+    ''' <summary>
+    ''' Opens the custom bootargs file, made empty when there is none, in the desktop's editor.
+    ''' </summary>
+    Private Sub CmdCustom_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CmdCustom.Click
+        If Not IO.File.Exists(Application.StartupPath & Custom_file) Then IO.File.WriteAllText(Application.StartupPath & Custom_file, "")
+        Process.Start(Application.StartupPath & Custom_file)
+    End Sub
+
+    ''' <summary>
+    ''' Saves the box's environment as name=value lines, the form in which Custom sends it back.
+    ''' </summary>
+    Private Sub CmdSaveBootargs_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CmdSaveBootargs.Click
+        SaveFileDialog1.InitialDirectory = Application.StartupPath
+        SaveFileDialog1.FileName = Custom_file.Substring(1)
+        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
+        CmdSaveBootargs.Enabled = False
+        TxtSerial.Text = ""
+        Call Serial_Write("printenv" & Chr(10))
+        While Prompt() = False
+            Application.DoEvents()
+        End While
+        Dim lines As New List(Of String)
+        For Each line As String In TxtSerial.Text.Split(Chr(10))
+            If line.Contains("=") Then lines.Add(line)
+        Next
+        IO.File.WriteAllText(SaveFileDialog1.FileName, String.Join(vbCrLf, lines) & vbCrLf)
+        CmdSaveBootargs.Enabled = True
+    End Sub
+
 End Class

@@ -825,6 +825,7 @@ Partial Class Frmmain
         '
         'CmdCustom
         '
+        Me.CmdCustom.Enabled = False
         Me.CmdCustom.Location = New System.Drawing.Point(609, 324)
         Me.CmdCustom.Name = "CmdCustom"
         Me.CmdCustom.Size = New System.Drawing.Size(87, 23)
