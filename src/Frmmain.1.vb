@@ -48,6 +48,7 @@ Partial Public Class Frmmain
     Const Settings_file As String = "\CyroTra.ini"
     Const Log_file As String = "\CyroTra.log"
     Const Custom_file As String = "\custom_bootargs.txt"
+    Const Reseller_file As String = "\resellers.txt"
 
     Private Sub Frmmain_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         If IO.File.Exists(Application.StartupPath & Settings_file) Then
@@ -74,6 +75,11 @@ Partial Public Class Frmmain
         Label35.Visible = B_atc1000
         TxtATCip.Visible = B_atc1000
         TxtATCport.Visible = B_atc1000
+        If IO.File.Exists(Application.StartupPath & Reseller_file) Then
+            For Each line As String In IO.File.ReadAllLines(Application.StartupPath & Reseller_file)
+                If line.Trim() <> "" Then CmbReseller.Items.Add(line.Trim())
+            Next
+        End If
         comports()
         Check_settings()
     End Sub
@@ -252,6 +258,72 @@ Partial Public Class Frmmain
 
     Private Sub Label25_Trace(ByVal value As Integer)
         Bevestig_Orgflash()
+    End Sub
+
+    ''' <summary>
+    ''' A line of the resellers file is a name followed by the two words of its reseller-id.
+    ''' </summary>
+    Private Sub CmbReseller_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CmbReseller.SelectedIndexChanged
+        Dim words() As String = CmbReseller.SelectedItem.ToString().Split(New Char() {" "c, vbTab}, StringSplitOptions.RemoveEmptyEntries)
+        If words.Length >= 2 Then
+            TxtReseller.Text = words(words.Length - 2)
+            TxtLoader.Text = words(words.Length - 1)
+        End If
+    End Sub
+
+    Private Sub ChkManual_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ChkManual.CheckedChanged
+        TxtReseller.ReadOnly = Not ChkManual.Checked
+        TxtLoader.ReadOnly = Not ChkManual.Checked
+    End Sub
+
+    ''' <summary>
+    ''' Writes the reseller-id into its flash sector: the sector is copied to RAM, the two words put in,
+    ''' and the sector erased and written back.
+    ''' </summary>
+    Private Sub CmdSetreseller_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CmdSetreseller.Click
+        If Not (Regex.IsMatch(TxtReseller.Text, "^[0-9A-Fa-f]{8}$") And Regex.IsMatch(TxtLoader.Text, "^[0-9A-Fa-f]{8}$")) Then
+            Debug_log("Reseller-id NOK !!!")
+            MsgBox("Please check the reseller-id !!!" & n & "Two times 8 hex digits", MsgBoxStyle.Exclamation, Me.Text)
+            Exit Sub
+        End If
+        Dim sector_end As String = Hex(CLng("&H" & Reseller_adres) + &HFFFFL)
+        Dim commands() As String = {"cp.b " & Reseller_adres & " a4000000 10000", _
+            "mw.l a4000000 " & TxtReseller.Text, "mw.l a4000004 " & TxtLoader.Text, _
+            "protect off " & Reseller_adres & " " & sector_end, "erase " & Reseller_adres & " " & sector_end, _
+            "cp.b a4000000 " & Reseller_adres & " 10000", "protect on " & Reseller_adres & " " & sector_end}
+
+        CmdSetreseller.Enabled = False
+        GroupBox1.Enabled = False
+        GroupBox2.Enabled = False
+        GroupBox3.Enabled = False
+        GroupBox5.Enabled = False
+        GroupBox6.Enabled = False
+        GroupBox7.Enabled = False
+        GroupBox8.Enabled = False
+        GroupBox10.Enabled = False
+        GroupBox14.Enabled = False
+        TxtStatus13.Text = ""
+        TxtStatus13.AppendText("Set reseller-id " & TxtReseller.Text & " " & TxtLoader.Text & n & n)
+        For Each command As String In commands
+            TxtSerial.Text = ""
+            TxtStatus13.AppendText(command & n)
+            Serial_Write(command & vbLf)
+            While Prompt() = False
+                Application.DoEvents()
+            End While
+        Next
+        TxtStatus13.AppendText(n & "Done" & n)
+        CmdSetreseller.Enabled = True
+        GroupBox1.Enabled = True
+        GroupBox2.Enabled = True
+        GroupBox3.Enabled = True
+        GroupBox5.Enabled = True
+        GroupBox6.Enabled = True
+        GroupBox7.Enabled = True
+        GroupBox8.Enabled = True
+        GroupBox10.Enabled = True
+        GroupBox14.Enabled = True
+        Check_Reseller()
     End Sub
 
 End Class
