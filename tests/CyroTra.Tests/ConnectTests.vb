@@ -18,14 +18,6 @@ Public Class ConnectTests
         box = Nothing
     End Sub
 
-    ''' <summary>Sends a command as the program does and pumps until the box's prompt is back.</summary>
-    Private Function Ask(ByVal command As String) As String
-        form.TxtSerial.Text = ""
-        Run(form, "Serial_Write", command & vbLf)
-        Pump(Function() form.Prompt())
-        Return form.TxtSerial.Text
-    End Function
-
     <Test>
     Public Sub Connect_through_the_ATC1000_reads_the_box()
         box = New Box()
@@ -64,9 +56,9 @@ Public Class ConnectTests
     Public Sub Console_reaches_the_window_and_the_log_line_by_line()
         box = New Box()
         form = box.Connect()
-        StringAssert.Contains("printenv bootcmd" & vbLf & "bootcmd=bootm a0040000" & vbLf, Ask("printenv bootcmd"))
+        StringAssert.Contains("printenv bootcmd" & vbLf & "bootcmd=bootm a0040000" & vbLf, Ask(form, "printenv bootcmd"))
         ' The log holds back the text after the last line feed until the next reply.
-        Ask("printenv ipaddr")
+        Ask(form, "printenv ipaddr")
         Pump(Function() File.ReadAllText(Side("CyroTra.log")).Contains("bootcmd=bootm a0040000"))
     End Sub
 
@@ -74,7 +66,7 @@ Public Class ConnectTests
     Public Sub Read_shows_the_box_settings()
         box = New Box()
         form = box.Connect()
-        Ask("setenv gatewayip 127.0.0.9")
+        Ask(form, "setenv gatewayip 127.0.0.9")
         form.CmdRead.PerformClick()
         Pump(Function() form.TextBox2.Text <> "")
         Assert.AreEqual("127.0.0.9", form.TextBox4.Text)
@@ -100,8 +92,8 @@ Public Class ConnectTests
         form.CmdReadGate.PerformClick()
         Run(form, "Serial_Write", "reset" & vbLf)
         Pump(Function() form.TxtSerial.Text.Contains("autoboot"))
-        Ask("")
-        StringAssert.Contains("gatewayip=127.0.0.5", Ask("printenv gatewayip"))
+        Ask(form, "")
+        StringAssert.Contains("gatewayip=127.0.0.5", Ask(form, "printenv gatewayip"))
     End Sub
 
     <Test>
@@ -113,7 +105,7 @@ Public Class ConnectTests
         form.CmdAll.PerformClick()
         Assert.AreEqual(6, form.TxtStatus14.Lines.Count(Function(l) l <> ""))
         StringAssert.Contains("setenv ethaddr 00:1A:2B:3C:4D:99", form.TxtStatus14.Text)
-        StringAssert.Contains("ethaddr=00:1A:2B:3C:4D:99", Ask("printenv"))
+        StringAssert.Contains("ethaddr=00:1A:2B:3C:4D:99", Ask(form, "printenv"))
         StringAssert.Contains("netmask=255.255.0.0", form.TxtSerial.Text)
         Assert.IsTrue(form.GroupBox8.Enabled)
     End Sub

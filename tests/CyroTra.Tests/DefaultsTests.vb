@@ -22,13 +22,6 @@ Public Class DefaultsTests
         box.Dispose()
     End Sub
 
-    Private Function Env(ByVal name As String) As String
-        form.TxtSerial.Text = ""
-        Run(form, "Serial_Write", "printenv " & name & vbLf)
-        Pump(Function() form.Prompt())
-        Return form.TxtSerial.Text
-    End Function
-
     ''' <summary>Clicks at a point of a control with the X server's pointer, as a user does.</summary>
     Private Sub ClickAt(ByVal c As Control, ByVal p As Drawing.Point, Optional ByVal click As Boolean = True)
         Dim s As Drawing.Point = c.PointToScreen(p)
@@ -42,10 +35,10 @@ Public Class DefaultsTests
         form.CmdBootdesc.PerformClick()
         Assert.AreEqual(41, form.TxtStatus1.Lines.Count(Function(l) l.StartsWith("set") Or l = "saveenv"))
         StringAssert.Contains("Done setting default bootdesc_x", Messages.Last())
-        StringAssert.Contains("bootdesc_2=USB II", Env("bootdesc_2"))
-        StringAssert.Contains("default=2", Env("default"))
-        StringAssert.Contains("menutimeout=3000", Env("menutimeout"))
-        StringAssert.Contains("not defined", Env("bootdesc_5"))
+        StringAssert.Contains("bootdesc_2=USB II", Ask(form, "printenv bootdesc_2"))
+        StringAssert.Contains("default=2", Ask(form, "printenv default"))
+        StringAssert.Contains("menutimeout=3000", Ask(form, "printenv menutimeout"))
+        StringAssert.Contains("not defined", Ask(form, "printenv bootdesc_5"))
     End Sub
 
     <Test>
@@ -54,7 +47,7 @@ Public Class DefaultsTests
         form.ChkCustom.Checked = True
         form.CmdBootdesc.PerformClick()
         Assert.AreEqual({"set bootdesc_5 'Mine'", "set bootcmd_5 'bootm a0040000'"}, form.TxtStatus1.Lines.Where(Function(l) l.StartsWith("set")).ToArray())
-        StringAssert.Contains("bootdesc_5=Mine", Env("bootdesc_5"))
+        StringAssert.Contains("bootdesc_5=Mine", Ask(form, "printenv bootdesc_5"))
         File.WriteAllText(Side("custom_bootargs.txt"), "")
         form.CmdBootdesc.PerformClick()
         StringAssert.Contains("Custom bootargs file is empty", Messages.Last())
@@ -86,10 +79,10 @@ Public Class DefaultsTests
     Public Sub Set_boot_default_saves_the_chosen_entry()
         form.RadioButton3.Checked = True
         form.CmdDefault.PerformClick()
-        StringAssert.Contains("default=1", Env("default"))
+        StringAssert.Contains("default=1", Ask(form, "printenv default"))
         form.RadioButton2.Checked = True
         form.CmdDefault.PerformClick()
-        StringAssert.Contains("default=9", Env("default"))
+        StringAssert.Contains("default=9", Ask(form, "printenv default"))
         StringAssert.Contains("Set boot default to E2 Flash boot", form.TxtStatus1.Text)
     End Sub
 
@@ -97,7 +90,7 @@ Public Class DefaultsTests
     Public Sub Menu_timeout_is_set_and_saved()
         form.TxtMenuTimeout.Text = "1500"
         form.CmdSetBoottimeout.PerformClick()
-        StringAssert.Contains("menutimeout=1500", Env("menutimeout"))
+        StringAssert.Contains("menutimeout=1500", Ask(form, "printenv menutimeout"))
     End Sub
 
     <Test>

@@ -69,6 +69,14 @@ Module Driver
         Return c.IsHandleCreated AndAlso c.Controls.Cast(Of Control).Where(Function(x) x.Visible).All(AddressOf Created)
     End Function
 
+    ''' <summary>Sends a command as the program does and pumps until the box's prompt is back.</summary>
+    Public Function Ask(ByVal form As CyroTra.Frmmain, ByVal command As String) As String
+        form.TxtSerial.Text = ""
+        Run(form, "Serial_Write", command & vbLf)
+        Pump(Function() form.Prompt())
+        Return form.TxtSerial.Text
+    End Function
+
     Public Function Field(ByVal form As CyroTra.Frmmain, ByVal name As String) As Object
         Return GetType(CyroTra.Frmmain).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form)
     End Function

@@ -35,22 +35,15 @@ Public Class InstallTests
         box = Nothing
     End Sub
 
-    Private Function Ask(ByVal command As String) As String
-        form.TxtSerial.Text = ""
-        Run(form, "Serial_Write", command & vbLf)
-        Pump(Function() form.Prompt())
-        Return form.TxtSerial.Text
-    End Function
-
     ''' <summary>The box's own CRC of a flash range, once it is back at its prompt.</summary>
     Private Function FlashCrc(ByVal address As String, ByVal length As String) As String
         If Not form.Prompt() Then
             form.TxtSerial.Text = ""
             Run(form, "Serial_Write", "reset" & vbLf)
             Pump(Function() form.TxtSerial.Text.Contains("autoboot"))
-            Ask("")
+            Ask(form, "")
         End If
-        Dim reply As String = Ask("crc " & address & " " & length)
+        Dim reply As String = Ask(form, "crc " & address & " " & length)
         Return Mid(reply, InStr(reply, "==>") + 4, 8).ToUpper
     End Function
 
@@ -67,15 +60,15 @@ Public Class InstallTests
         StringAssert.EndsWith("Recovery image installed" & vbLf, form.TxtStatus.Text.Replace(vbCr, ""))
         StringAssert.Contains("CRC check OK", form.TxtStatus.Text)
         Assert.AreEqual(form.GetCRC32(Side("urecoverAT_700.app")), FlashCrc("a0300000", "1d00000"))
-        StringAssert.Contains("bootcmd_0=run hwnfconf;run ipconf; run bootargs_0;bootm a0300000", Ask("printenv bootcmd_0"))
+        StringAssert.Contains("bootcmd_0=run hwnfconf;run ipconf; run bootargs_0;bootm a0300000", Ask(form, "printenv bootcmd_0"))
     End Sub
 
     <Test>
     Public Sub Recovery_from_USB_stops_before_erasing_when_the_CRC_differs()
         Connect()
         File.WriteAllBytes(Path.Combine(box.Usb, "urecoverAT_700.app"), New Byte(30408703) {})
-        Ask("mw.l a4000000 12345678")
-        Ask("cp.b a4000000 a0300000 4")
+        Ask(form, "mw.l a4000000 12345678")
+        Ask(form, "cp.b a4000000 a0300000 4")
         Dim before As String = FlashCrc("a0300000", "1d00000")
         form.ChkUSBrecovery.Checked = True
         StringAssert.Contains("urecoverAT_700.app", form.Label29.Text)
@@ -97,8 +90,8 @@ Public Class InstallTests
         StringAssert.EndsWith("End installing Mini U-boot" & vbLf, form.TxtStatus2.Text.Replace(vbCr, ""))
         StringAssert.Contains("CRC check OK", form.TxtStatus2.Text)
         Assert.AreEqual(form.GetCRC32(Side("ubootflasherMini.app")), FlashCrc("a0030000", "ff21"))
-        StringAssert.Contains("bootcmd=bootm a0030000", Ask("printenv bootcmd"))
-        StringAssert.Contains("Protected 1 sectors", Ask("protect on a0030000 a003ffff"))
+        StringAssert.Contains("bootcmd=bootm a0030000", Ask(form, "printenv bootcmd"))
+        StringAssert.Contains("Protected 1 sectors", Ask(form, "protect on a0030000 a003ffff"))
     End Sub
 
     <Test>
@@ -185,7 +178,7 @@ Public Class InstallTests
         StringAssert.EndsWith("Done" & vbLf, form.TxtStatus11.Text.Replace(vbCr, ""))
         StringAssert.Contains("Enigma2 Image installed.", Messages.Last())
         Assert.AreEqual(form.GetCRC32(Path.Combine(Images, "e2.img")), FlashCrc("a0040000", "1fc0000"))
-        StringAssert.Contains("default=9", Ask("printenv default"))
+        StringAssert.Contains("default=9", Ask(form, "printenv default"))
     End Sub
 
     <Test>
@@ -195,7 +188,7 @@ Public Class InstallTests
         StringAssert.Contains("CRC check OK", form.TxtStatus12.Text)
         StringAssert.Contains("Original Image installed.", Messages.Last())
         Assert.AreEqual(form.GetCRC32(Path.Combine(Images, "orig.img")), FlashCrc("a0300000", "1d00000"))
-        StringAssert.Contains("default=0", Ask("printenv default"))
+        StringAssert.Contains("default=0", Ask(form, "printenv default"))
     End Sub
 
     <Test>

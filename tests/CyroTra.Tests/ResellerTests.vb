@@ -42,10 +42,7 @@ Public Class ResellerTests
         Pump(Function() form.TxtCReseller.Text = "DEADBEEF")
         Assert.AreEqual("00000001", form.TxtCLoader.Text)
         ' The rest of the sector is kept.
-        form.TxtSerial.Text = ""
-        Run(form, "Serial_Write", "md.l a0020008 1" & vbLf)
-        Pump(Function() form.Prompt())
-        StringAssert.Contains("a0020008: ffffffff", form.TxtSerial.Text)
+        StringAssert.Contains("a0020008: ffffffff", Ask(form, "md.l a0020008 1"))
     End Sub
 
     <Test>
