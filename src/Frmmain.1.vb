@@ -292,16 +292,11 @@ Partial Public Class Frmmain
             "protect off " & Reseller_adres & " " & sector_end, "erase " & Reseller_adres & " " & sector_end, _
             "cp.b a4000000 " & Reseller_adres & " 10000", "protect on " & Reseller_adres & " " & sector_end}
 
-        CmdSetreseller.Enabled = False
-        GroupBox1.Enabled = False
-        GroupBox2.Enabled = False
-        GroupBox3.Enabled = False
-        GroupBox5.Enabled = False
-        GroupBox6.Enabled = False
-        GroupBox7.Enabled = False
-        GroupBox8.Enabled = False
-        GroupBox10.Enabled = False
-        GroupBox14.Enabled = False
+        ' The other tabs and the connection stay locked while the flash is written.
+        Dim locked() As Control = {CmdSetreseller, GroupBox1, GroupBox2, GroupBox3, GroupBox5, GroupBox6, GroupBox7, GroupBox8, GroupBox10, GroupBox14}
+        For Each c As Control In locked
+            c.Enabled = False
+        Next
         TxtStatus13.Text = ""
         TxtStatus13.AppendText("Set reseller-id " & TxtReseller.Text & " " & TxtLoader.Text & n & n)
         For Each command As String In commands
@@ -313,16 +308,9 @@ Partial Public Class Frmmain
             End While
         Next
         TxtStatus13.AppendText(n & "Done" & n)
-        CmdSetreseller.Enabled = True
-        GroupBox1.Enabled = True
-        GroupBox2.Enabled = True
-        GroupBox3.Enabled = True
-        GroupBox5.Enabled = True
-        GroupBox6.Enabled = True
-        GroupBox7.Enabled = True
-        GroupBox8.Enabled = True
-        GroupBox10.Enabled = True
-        GroupBox14.Enabled = True
+        For Each c As Control In locked
+            c.Enabled = True
+        Next
         Check_Reseller()
     End Sub
 
