@@ -110,8 +110,9 @@ Partial Public Class Frmmain
     Private Sub Einde()
         b_start_Icon = False
         B_Serial_open = False
-        ' Settings are saved before End, which ends the process without waiting for the receive
-        ' thread.
+        ' End waits for the receive thread while it blocks in ReadExisting; a line feed makes the
+        ' box answer, as in Disconnect.
+        If Not B_atc1000 Then Serial_Write(vbLf)
         Check_settings()
         Save_settings()
         End

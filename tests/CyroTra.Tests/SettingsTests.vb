@@ -87,33 +87,42 @@ Public Class SettingsTests
     End Sub
 
     <Test>
-    Public Sub Exit_saves_the_settings_and_ends_the_program()
+    Public Sub Exit_while_connected_saves_the_settings_and_ends_the_program()
         Dim dir As String = Path.GetDirectoryName(GetType(CyroTra.Frmmain).Assembly.Location)
         Dim ini As String = Path.Combine(dir, "CyroTra.ini")
-        File.WriteAllLines(ini, {"ip=10.0.0.9", "gateway=10.0.0.1", "serverip=10.0.0.2", "submask=255.255.255.0", "mac=00:11:22:33:44:55"})
-        Dim program As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(dir, "CyroTra.exe") & """") With {.UseShellExecute = False})
-        Try
-            ' Mono gives each control an X window named by its caption.
-            Dim window As String = ""
-            Dim stopAt As DateTime = Now.AddSeconds(30)
-            Do While window = "" And Now < stopAt
-                Threading.Thread.Sleep(500)
-                window = Shell("xdotool search --onlyvisible --name ^Exit$").Trim()
-            Loop
-            Shell("xdotool mousemove --window " & window & " 10 10 click 1")
-            Assert.IsTrue(program.WaitForExit(20000), "the program did not end: " & window)
-            StringAssert.Contains("ip=10.0.0.9", File.ReadAllText(ini))
-            StringAssert.Contains("tftp512=False", File.ReadAllText(ini))
-        Finally
-            If Not program.HasExited Then program.Kill()
-        End Try
+        Dim log As String = Path.Combine(dir, "CyroTra.log")
+        Using box As New Box(serial:=True)
+            File.Copy(Side("CyroTra.ini"), ini, True)
+            File.Delete(log)
+            Dim program As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(dir, "CyroTra.exe") & """") With {.UseShellExecute = False})
+            Try
+                Click("Connect")
+                ' The box settings are read once the last of them, the netmask, is asked for. The
+                ' message boxes on the install files, which are missing here, are closed on the way.
+                Dim stopAt As DateTime = Now.AddSeconds(30)
+                Do Until (File.Exists(log) AndAlso File.ReadAllText(log).Contains("printenv netmask")) Or Now > stopAt
+                    Click("OK", 0)
+                Loop
+                Click("Exit")
+                Assert.IsTrue(program.WaitForExit(20000), "the program did not end")
+                StringAssert.Contains("port=/dev/ttyUSB" & box.Port, File.ReadAllText(ini))
+                StringAssert.Contains("mac=00:1A:2B:3C:4D:5E", File.ReadAllText(ini))
+                StringAssert.Contains("tftp512=False", File.ReadAllText(ini))
+            Finally
+                If Not program.HasExited Then program.Kill()
+            End Try
+        End Using
     End Sub
 
-    Private Shared Function Shell(ByVal command As String) As String
-        Dim p As Process = Process.Start(New ProcessStartInfo("sh", "-c '" & command & "'") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim output As String = p.StandardOutput.ReadToEnd()
-        p.WaitForExit()
-        Return output
-    End Function
+    ''' <summary>Clicks the button of that caption once it shows: Mono gives each control an X window named by its caption.</summary>
+    Private Shared Sub Click(ByVal caption As String, Optional ByVal seconds As Integer = 30)
+        Dim stopAt As DateTime = Now.AddSeconds(seconds)
+        Do
+            Dim xdotool As Process = Process.Start("xdotool", "search --onlyvisible --name ^" & caption & "$ mousemove --window %1 10 10 click 1")
+            xdotool.WaitForExit()
+            If xdotool.ExitCode = 0 Then Exit Do
+            Threading.Thread.Sleep(500)
+        Loop While Now < stopAt
+    End Sub
 
 End Class
