@@ -132,6 +132,7 @@ Partial Public Class Frmmain
             Next lin
             ' The custom list has no saveenv of its own. Without this one, the values are lost at
             ' the next power cycle.
+            TxtSerial.Text = ""
             Call Serial_Write("saveenv" & Chr(10))
             While Prompt() = False
                 Application.DoEvents()
@@ -350,6 +351,7 @@ CmdBootdesc_Click_exit:
             Application.DoEvents()
         End While
 
+        TxtSerial.Text = ""
         Call Serial_Write("saveenv" & Chr(10))
         While Prompt() = False
             Application.DoEvents()
@@ -397,6 +399,7 @@ CmdBootdesc_Click_exit:
             Application.DoEvents()
         End While
 
+        TxtSerial.Text = ""
         Call Serial_Write("saveenv" & Chr(10))
         While Prompt() = False
             Application.DoEvents()

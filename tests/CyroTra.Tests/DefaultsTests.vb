@@ -79,6 +79,8 @@ Public Class DefaultsTests
     Public Sub Set_boot_default_saves_the_chosen_entry()
         form.RadioButton3.Checked = True
         form.CmdDefault.PerformClick()
+        ' The job ends once saveenv has answered, not on the prompt before it.
+        StringAssert.Contains("Saving Environment", form.TxtSerial.Text)
         StringAssert.Contains("default=1", Ask(form, "printenv default"))
         form.RadioButton2.Checked = True
         form.CmdDefault.PerformClick()
@@ -90,6 +92,7 @@ Public Class DefaultsTests
     Public Sub Menu_timeout_is_set_and_saved()
         form.TxtMenuTimeout.Text = "1500"
         form.CmdSetBoottimeout.PerformClick()
+        StringAssert.Contains("Saving Environment", form.TxtSerial.Text)
         StringAssert.Contains("menutimeout=1500", Ask(form, "printenv menutimeout"))
     End Sub
 
