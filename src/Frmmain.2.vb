@@ -150,7 +150,7 @@ Partial Public Class Frmmain
                         S_logpart = Mid(tt, findLF)
                     End If
                 Else
-                    Debug_log(tt)
+                    Debug_log(S_logpart & tt)
                     S_logpart = Nothing
                 End If
             End If

@@ -56,9 +56,18 @@ Public Class ConnectTests
     Public Sub Console_reaches_the_window_and_the_log_line_by_line()
         box = New Box()
         form = box.Connect()
-        StringAssert.Contains("printenv bootcmd" & vbLf & "bootcmd=bootm a0040000" & vbLf, Ask(form, "printenv bootcmd"))
-        ' The log holds back the text after the last line feed until the next reply.
-        Ask(form, "printenv ipaddr")
+        File.Delete(Side("CyroTra.log"))
+        form.TxtSerial.Text = ""
+        Run(form, "Serial_Write", "printenv bootcmd" & vbLf)
+        ' Unpumped, the receive thread waits in Invoke, and the rest of the reply comes in one read.
+        Threading.Thread.Sleep(500)
+        Pump(Function() form.Prompt())
+        StringAssert.Contains("printenv bootcmd" & vbLf & "bootcmd=bootm a0040000" & vbLf, form.TxtSerial.Text)
+        ' The log holds back the text after a read's first line feed until the next read, here
+        ' the echo of a lone "p".
+        Run(form, "Serial_Write", "p")
+        Pump(Function() form.TxtSerial.Text.EndsWith("p"))
+        Ask(form, "rintenv ipaddr")
         Pump(Function() File.ReadAllText(Side("CyroTra.log")).Contains("bootcmd=bootm a0040000"))
     End Sub
 
