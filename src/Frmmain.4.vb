@@ -82,10 +82,12 @@ Partial Public Class Frmmain
                     If Len(strhex1) = 4 Then
                         ' Opcode 6 followed by "blksize", a zero byte, the size as decimal ASCII
                         ' digits and a closing zero. For example, 1024 is sent as "1","0","2","4".
-                        ' Only 3- and 4-digit sizes get this packet.
+                        ' Only 3- to 5-digit sizes get this packet.
                         ACK1 = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(strhex1, 1, 1)), Asc(Mid(strhex1, 2, 1)), Asc(Mid(strhex1, 3, 1)), Asc(Mid(strhex1, 4, 1)), 0}
                     ElseIf Len(strhex1) = 3 Then
                         ACK1 = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(strhex1, 1, 1)), Asc(Mid(strhex1, 2, 1)), Asc(Mid(strhex1, 3, 1)), 0}
+                    ElseIf Len(strhex1) = 5 Then
+                        ACK1 = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(strhex1, 1, 1)), Asc(Mid(strhex1, 2, 1)), Asc(Mid(strhex1, 3, 1)), Asc(Mid(strhex1, 4, 1)), Asc(Mid(strhex1, 5, 1)), 0}
                     End If
                     listenerTrace1.SendTo(ACK1, 0, ACK1.Length, SocketFlags.None, remote)
                 End If
@@ -103,7 +105,7 @@ Partial Public Class Frmmain
             ' Here filesize is at least 131072, so this single-packet branch needs a block size of
             ' at least that.
             If filesize < (Blksize + 1) Then
-                fS3 = New System.IO.FileStream(file, IO.FileMode.Open)
+                fS3 = New System.IO.FileStream(file, IO.FileMode.Open, IO.FileAccess.Read)
                 fR3 = New System.IO.BinaryReader(fS3)
                 DATA = fR3.ReadBytes(fS3.Length) ' Dump de volledige file uit in DATA'
                 fR3.Close()
@@ -127,7 +129,7 @@ Partial Public Class Frmmain
 
 
                 percent = 0
-                ff3 = New System.IO.FileStream(file, IO.FileMode.Open)
+                ff3 = New System.IO.FileStream(file, IO.FileMode.Open, IO.FileAccess.Read)
                 fR3 = New System.IO.BinaryReader(ff3)
                 image = fR3.ReadBytes(ff3.Length) ' Dump de volledige file uit in DATA'
                 fR3.Close()
@@ -143,7 +145,8 @@ Partial Public Class Frmmain
                     chksum_array(x) = 255
                 Next
                 ReDim bool_acknr(no_upload_sectors)
-                fs2 = 1
+                ' No block comes before the first, so no acknowledgement counts as a repeat yet.
+                fs2 = -1
                 ' The checksum covers the whole buffer as sent, including the boot-argument area
                 ' and the padding.
                 CRC32 = GetCRC32_bootarg(chksum_array)
@@ -193,8 +196,9 @@ LabelWaiting1:      ' send data
                         If Not b_send Or B_Timeout Then GoTo LabelExit
 
                         ' The acknowledgement of the previous block came back instead of the
-                        ' current one, so the current block is resent. The first such repeat per
-                        ' block number is recorded in bool_acknr. A later repeat of the same
+                        ' current one, so the current block is resent and Oacknr cleared, so that
+                        ' the wait goes on for this block's acknowledgement. The first such repeat
+                        ' per block number is recorded in bool_acknr. A later repeat of the same
                         ' number moves on to the next block without waiting.
                         If Oacknr = fs2 Then
                             If Oacknr < no_upload_sectors Then
@@ -209,6 +213,7 @@ LabelWaiting1:      ' send data
                             ' More than five resends of one block end the transfer.
                             If reta1 > 5 Then GoTo LabelExit
                             Debug.Print("Send Block Again " & Str(I) & " size: " & Str(I * Blksize) & "/" & Str(filesize) & " - Sourceport: " & Str(SrcP))
+                            Oacknr = 0
                             GoTo LabelWaiting1
                         End If
                     Loop
@@ -290,7 +295,7 @@ LabelExit:
             ReDim lbytes(3)
             Dim fr3bis As System.IO.BinaryReader
             ' This upload sends the file exactly as read, with no boot-argument area in front.
-            Dim ff3bis As System.IO.FileStream = New System.IO.FileStream(fileUrecAT700, IO.FileMode.Open)
+            Dim ff3bis As System.IO.FileStream = New System.IO.FileStream(fileUrecAT700, IO.FileMode.Open, IO.FileAccess.Read)
             fr3bis = New System.IO.BinaryReader(ff3bis)
             DATA1 = fr3bis.ReadBytes(ff3bis.Length)
             fr3bis.Close()
@@ -306,6 +311,8 @@ LabelExit:
                         ACK1 = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(strhex1, 1, 1)), Asc(Mid(strhex1, 2, 1)), Asc(Mid(strhex1, 3, 1)), Asc(Mid(strhex1, 4, 1)), 0}
                     ElseIf Len(strhex1) = 3 Then
                         ACK1 = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(strhex1, 1, 1)), Asc(Mid(strhex1, 2, 1)), Asc(Mid(strhex1, 3, 1)), 0}
+                    ElseIf Len(strhex1) = 5 Then
+                        ACK1 = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(strhex1, 1, 1)), Asc(Mid(strhex1, 2, 1)), Asc(Mid(strhex1, 3, 1)), Asc(Mid(strhex1, 4, 1)), Asc(Mid(strhex1, 5, 1)), 0}
                     End If
                     listenerTrace1.SendTo(ACK1, 0, ACK1.Length, SocketFlags.None, remote)
                 End If
@@ -320,10 +327,10 @@ LabelExit:
             filesize = New System.IO.FileInfo(fileUrecAT700).Length
             Debug.Print("Filesize: " & Str(filesize) & " - crc32: " & GetCRC32(fileUrecAT700))
 
-            ' Files no larger than one block go out as block 1 in a single packet, without waiting
-            ' for an acknowledgement.
-            If filesize < (Blksize + 1) Then
-                fS3 = New System.IO.FileStream(fileUrecAT700, IO.FileMode.Open)
+            ' Files smaller than one block go out as block 1 in a single packet, without waiting
+            ' for an acknowledgement; a full block needs the empty one after it.
+            If filesize < Blksize Then
+                fS3 = New System.IO.FileStream(fileUrecAT700, IO.FileMode.Open, IO.FileAccess.Read)
                 fR3 = New System.IO.BinaryReader(fS3)
                 DATA = fR3.ReadBytes(fS3.Length) ' Dump de volledige file uit in DATA'
                 fR3.Close()
@@ -345,7 +352,8 @@ LabelExit:
 
                 percent4 = 0
                 ReDim bool_acknr(no_upload_sectors)
-                fs2 = 1
+                ' No block comes before the first, so no acknowledgement counts as a repeat yet.
+                fs2 = -1
                 ' Here the checksum covers only the file bytes.
                 CRC32 = GetCRC32_bootarg(DATA1)
                 Debug.Print("Memory CRC32: " & CRC32)
@@ -393,6 +401,7 @@ LabelWaiting1:      ' send data
                             reta1 = reta1 + 1
                             If reta1 > 5 Then GoTo LabelExit
                             Debug.Print("Send Block Again " & Str(I) & " size: " & Str(I * Blksize) & "/" & Str(filesize) & " - Sourceport: " & Str(SrcP))
+                            Oacknr = 0
                             GoTo LabelWaiting1
                         End If
                     Loop

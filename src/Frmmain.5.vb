@@ -48,7 +48,7 @@ Partial Public Class Frmmain
             Dim memory(blksize - 1) As Byte
             Dim bytesToSend2(3) As Byte
 
-            Dim F_In_memory As New IO.FileStream(fileMini, IO.FileMode.Open)
+            Dim F_In_memory As New IO.FileStream(fileMini, IO.FileMode.Open, IO.FileAccess.Read)
             Dim Dbyr As New IO.BinaryReader(F_In_memory)
             ' ReadBytes replaces the array with the whole file, so its earlier size does not
             ' matter.
@@ -60,7 +60,7 @@ Partial Public Class Frmmain
 
             Dim BlkStr1 As String
             ' When unchecked and a size is set, an options packet is sent: opcode 0,6, "blksize",
-            ' 0, the size as ASCII digits, then 0. Only 3- and 4-digit sizes get digits, for
+            ' 0, the size as ASCII digits, then 0. Only 3- to 5-digit sizes get digits, for
             ' example 1024 as "1","0","2","4".
             If Chk512.Checked = False Then
                 If L_Blksize <> 0 Then
@@ -70,6 +70,8 @@ Partial Public Class Frmmain
                         bytesToSend3 = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(BlkStr1, 1, 1)), Asc(Mid(BlkStr1, 2, 1)), Asc(Mid(BlkStr1, 3, 1)), Asc(Mid(BlkStr1, 4, 1)), 0}
                     ElseIf Len(BlkStr1) = 3 Then
                         bytesToSend3 = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(BlkStr1, 1, 1)), Asc(Mid(BlkStr1, 2, 1)), Asc(Mid(BlkStr1, 3, 1)), 0}
+                    ElseIf Len(BlkStr1) = 5 Then
+                        bytesToSend3 = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(BlkStr1, 1, 1)), Asc(Mid(BlkStr1, 2, 1)), Asc(Mid(BlkStr1, 3, 1)), Asc(Mid(BlkStr1, 4, 1)), Asc(Mid(BlkStr1, 5, 1)), 0}
                     End If
                     listenerTrace1.SendTo(bytesToSend3, 0, bytesToSend3.Length, SocketFlags.None, dstPoint1)
                 End If
@@ -81,10 +83,10 @@ Partial Public Class Frmmain
             filesize = New IO.FileInfo(fileMini).Length
             Debug.Print("Filesize: " & Str(filesize) & " - crc32: " & GetCRC32(fileMini))
 
-            ' A file of up to blksize bytes goes as one DATA packet numbered 1, with no wait for
-            ' an ack. A 512-byte file gives a 516-byte packet.
-            If filesize < (blksize + 1) Then
-                Dim F_In As New IO.FileStream(fileMini, IO.FileMode.Open)
+            ' A file smaller than blksize goes as one DATA packet numbered 1, with no wait for an
+            ' ack. A 500-byte file gives a 504-byte packet; a full block needs an empty one after it.
+            If filesize < blksize Then
+                Dim F_In As New IO.FileStream(fileMini, IO.FileMode.Open, IO.FileAccess.Read)
                 Dim Dbr As New IO.BinaryReader(F_In)
                 bytesToSend = Dbr.ReadBytes(F_In.Length)
                 Dbr.Close()
@@ -111,7 +113,8 @@ Partial Public Class Frmmain
                 ' Indexed by ack number, 1 to nr.
                 Dim send_check(nr) As Boolean
                 Dim prevOACK As Long
-                prevOACK = 1
+                ' No block comes before the first, so no ack counts as a repeat yet.
+                prevOACK = -1
 
                 CRC32 = GetCRC32_bootarg(memory)
                 Debug.Print("Memory CRC32: " & CRC32)
@@ -169,8 +172,8 @@ Sendagain:
                         ' end packet below.
                         If b_send = False Or B_Timeout = True Then GoTo refreshnr
                         ' A repeated ack for the previous block triggers one resend per ack
-                        ' number. send_check remembers it, and a second repeat of that same ack
-                        ' moves on to the next block.
+                        ' number, which then waits for a new ack. send_check remembers it, and a
+                        ' second repeat of that same ack moves on to the next block.
                         If Oacknr = prevOACK Then
                             If Oacknr < nr Then
                                 If send_check(Oacknr) = False Then
@@ -188,6 +191,7 @@ Sendagain:
                             End If
 
                             Debug.Print("Send Block Again " & Str(i) & " size: " & Str(i * blksize) & "/" & Str(filesize) & " - Sourceport: " & Str(SrcP))
+                            Oacknr = 0
                             GoTo Sendagain
                         End If
                     Loop
@@ -274,7 +278,7 @@ refreshnr:
             Dim memory(blksize - 1) As Byte
             Dim bytesToSend2(3) As Byte
 
-            Dim F_In_memory As New IO.FileStream(fileMaxi, IO.FileMode.Open)
+            Dim F_In_memory As New IO.FileStream(fileMaxi, IO.FileMode.Open, IO.FileAccess.Read)
             Dim Dbyr As New IO.BinaryReader(F_In_memory)
             memory = Dbyr.ReadBytes(F_In_memory.Length)
             Dbyr.Close()
@@ -293,6 +297,8 @@ refreshnr:
                         bytesToSend3 = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(BlkStr1, 1, 1)), Asc(Mid(BlkStr1, 2, 1)), Asc(Mid(BlkStr1, 3, 1)), Asc(Mid(BlkStr1, 4, 1)), 0}
                     ElseIf Len(BlkStr1) = 3 Then
                         bytesToSend3 = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(BlkStr1, 1, 1)), Asc(Mid(BlkStr1, 2, 1)), Asc(Mid(BlkStr1, 3, 1)), 0}
+                    ElseIf Len(BlkStr1) = 5 Then
+                        bytesToSend3 = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(BlkStr1, 1, 1)), Asc(Mid(BlkStr1, 2, 1)), Asc(Mid(BlkStr1, 3, 1)), Asc(Mid(BlkStr1, 4, 1)), Asc(Mid(BlkStr1, 5, 1)), 0}
                     End If
                     listenerTrace1.SendTo(bytesToSend3, 0, bytesToSend3.Length, SocketFlags.None, dstPoint1)
                 End If
@@ -304,8 +310,8 @@ refreshnr:
             Debug.Print("Filesize: " & Str(filesize) & " - crc32: " & GetCRC32(fileMaxi))
             Me.Debug_log("Filesize: " & Str(filesize) & " - crc32: " & GetCRC32(fileMaxi))
 
-            If filesize < (blksize + 1) Then
-                Dim F_In As New IO.FileStream(fileMaxi, IO.FileMode.Open)
+            If filesize < blksize Then
+                Dim F_In As New IO.FileStream(fileMaxi, IO.FileMode.Open, IO.FileAccess.Read)
                 Dim Dbr As New IO.BinaryReader(F_In)
                 bytesToSend = Dbr.ReadBytes(F_In.Length)
                 Dbr.Close()
@@ -329,7 +335,8 @@ refreshnr:
 
                 Dim send_check(nr) As Boolean
                 Dim prevOACK As Long
-                prevOACK = 1
+                ' No block comes before the first, so no ack counts as a repeat yet.
+                prevOACK = -1
 
                 CRC32 = GetCRC32_bootarg(memory)
                 Debug.Print("Memory CRC32: " & CRC32)
@@ -393,6 +400,7 @@ Sendagain:
 
                             Debug.Print("Send Block Again " & Str(i) & " size: " & Str(i * blksize) & "/" & Str(filesize) & " - Sourceport: " & Str(SrcP))
                             Me.Debug_log("Send Block Again " & Str(i) & " size: " & Str(i * blksize) & "/" & Str(filesize) & " - Sourceport: " & Str(SrcP))
+                            Oacknr = 0
                             GoTo Sendagain
                         End If
                     Loop

@@ -43,7 +43,7 @@ Partial Public Class Frmmain
             Dim data_tosend(L_Transfer - 1) As Byte
             Dim ACK(3) As Byte
 
-            Dim fsQ As New FileStream(fileUrecover, FileMode.Open)
+            Dim fsQ As New FileStream(fileUrecover, FileMode.Open, FileAccess.Read)
             Dim filereader As New BinaryReader(fsQ)
             ' The whole file is held in memory, and every block is cut from this array.
             data_tosend = filereader.ReadBytes(fsQ.Length)
@@ -61,8 +61,8 @@ Partial Public Class Frmmain
                     Dim TFTP_Option(1) As Byte
 
                     ' The option goes out as a TFTP option acknowledgment (opcode 6): "blksize", a
-                    ' zero byte, the size as decimal ASCII digits, then a zero byte. Only 3- and
-                    ' 4-digit sizes build a packet; 1024 gives 15 bytes.
+                    ' zero byte, the size as decimal ASCII digits, then a zero byte. Only 3- to
+                    ' 5-digit sizes build a packet; 1024 gives 15 bytes.
                     blksize = Trim(Str(L_Blksize))
                     If Len(blksize) = 4 Then
                         Dim tbytes1(14) As Byte
@@ -103,6 +103,8 @@ Partial Public Class Frmmain
                         tbytes1(13) = &H0
                         TFTP_Option = tbytes1
 
+                    ElseIf Len(blksize) = 5 Then
+                        TFTP_Option = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(blksize, 1, 1)), Asc(Mid(blksize, 2, 1)), Asc(Mid(blksize, 3, 1)), Asc(Mid(blksize, 4, 1)), Asc(Mid(blksize, 5, 1)), 0}
                     End If
 
                     listenerTrace1.SendTo(TFTP_Option, 0, TFTP_Option.Length, SocketFlags.None, ipeTinput)
@@ -115,11 +117,12 @@ Partial Public Class Frmmain
 
             filesize = New FileInfo(fileUrecover).Length
             Debug.Print("Filesize: " & Str(filesize) & " - crc32: " & GetCRC32(fileUrecover))
-            ' A file of up to L_Transfer bytes, including exactly L_Transfer, goes as one DATA
-            ' packet numbered 1, with no wait for its ACK.
-            If (filesize) < (L_Transfer + 1) Then
+            ' A file smaller than L_Transfer goes as one DATA packet numbered 1, with no wait for
+            ' its ACK. A file of exactly L_Transfer bytes is a full block and needs an empty one
+            ' after it, as below.
+            If (filesize) < (L_Transfer) Then
 
-                Dim fsO As New FileStream(fileUrecover, FileMode.Open)
+                Dim fsO As New FileStream(fileUrecover, FileMode.Open, FileAccess.Read)
 
                 Dim filereaderG As New BinaryReader(fsO)
                 dataReceived = filereaderG.ReadBytes(fsO.Length)
@@ -151,7 +154,8 @@ Partial Public Class Frmmain
                 End If
                 percent3 = 0
                 Dim bl_block_list(blocknr) As Boolean
-                Dim block_before As Long = 1
+                ' No block comes before the first, so no ACK counts as a repeat yet.
+                Dim block_before As Long = -1
 
                 CRC32 = GetCRC32_bootarg(data_tosend)
                 Debug.Print("Memory CRC32: " & CRC32)
@@ -213,9 +217,9 @@ resend_block:
 
                             If Oacknr < blocknr Then
                                 ' Each previous-block number causes at most one resend. Oacknr is
-                                ' not cleared before resending, so unless it changes during the
-                                ' next wait, the next pass finds the flag set and moves on to the
-                                ' next block without an ACK for this one.
+                                ' cleared before resending, so the wait goes on for this block's
+                                ' ACK; only a further repeat of the same ACK moves on to the next
+                                ' block.
                                 If bl_block_list(Oacknr) = False Then
                                     bl_block_list(Oacknr) = True
                                 Else
@@ -234,6 +238,7 @@ resend_block:
 
                             Debug.Print("Send Block Again " & Str(testblock) & " size: " & Str(testblock * L_Transfer) & "/" & Str(filesize) & " - Sourceport: " & Str(SrcP))
 
+                            Oacknr = 0
                             GoTo resend_block
 
                         End If
@@ -311,7 +316,7 @@ transfer_end:
             Dim data_tosend(L_Transfer - 1) As Byte
             Dim ACK(3) As Byte
 
-            Dim fsQ As New FileStream(TxtFullO.Text, FileMode.Open)
+            Dim fsQ As New FileStream(TxtFullO.Text, FileMode.Open, FileAccess.Read)
             Dim filereader As New BinaryReader(fsQ)
             data_tosend = filereader.ReadBytes(fsQ.Length)
             filereader.Close()
@@ -365,6 +370,8 @@ transfer_end:
                         tbytes1(13) = &H0
                         TFTP_Option = tbytes1
 
+                    ElseIf Len(blksize) = 5 Then
+                        TFTP_Option = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(blksize, 1, 1)), Asc(Mid(blksize, 2, 1)), Asc(Mid(blksize, 3, 1)), Asc(Mid(blksize, 4, 1)), Asc(Mid(blksize, 5, 1)), 0}
                     End If
 
                     listenerTrace1.SendTo(TFTP_Option, 0, TFTP_Option.Length, SocketFlags.None, ipeTinput)
@@ -377,9 +384,9 @@ transfer_end:
 
             filesize = New FileInfo(TxtFullO.Text).Length
             Debug.Print("Filesize: " & Str(filesize) & " - crc32: " & GetCRC32(TxtFullO.Text))
-            If (filesize) < (L_Transfer + 1) Then
+            If (filesize) < (L_Transfer) Then
 
-                Dim fsO As New FileStream(TxtFullO.Text, FileMode.Open)
+                Dim fsO As New FileStream(TxtFullO.Text, FileMode.Open, FileAccess.Read)
                 Dim filereaderG As New BinaryReader(fsO)
                 dataReceived = filereaderG.ReadBytes(fsO.Length)
                 filereaderG.Close()
@@ -404,7 +411,8 @@ transfer_end:
                 End If
                 percent5 = 0
                 Dim bl_block_list(blocknr) As Boolean
-                Dim block_before As Long = 1
+                ' No block comes before the first, so no ACK counts as a repeat yet.
+                Dim block_before As Long = -1
 
                 CRC32 = GetCRC32_bootarg(data_tosend)
                 Debug.Print("Memory CRC32: " & CRC32)
@@ -467,6 +475,7 @@ resend_block:
 
                             Debug.Print("Send Block Again " & Str(testblock) & " size: " & Str(testblock * L_Transfer) & "/" & Str(filesize) & " - Sourceport: " & Str(SrcP))
 
+                            Oacknr = 0
                             GoTo resend_block
 
                         End If
@@ -538,7 +547,7 @@ transfer_end:
             Dim data_tosend(L_Transfer - 1) As Byte
             Dim ACK(3) As Byte
 
-            Dim fsQ As New FileStream(TxtFullO1.Text, FileMode.Open)
+            Dim fsQ As New FileStream(TxtFullO1.Text, FileMode.Open, FileAccess.Read)
             Dim filereader As New BinaryReader(fsQ)
             data_tosend = filereader.ReadBytes(fsQ.Length)
             filereader.Close()
@@ -592,6 +601,8 @@ transfer_end:
                         tbytes1(13) = &H0
                         TFTP_Option = tbytes1
 
+                    ElseIf Len(blksize) = 5 Then
+                        TFTP_Option = {0, 6, Asc("b"), Asc("l"), Asc("k"), Asc("s"), Asc("i"), Asc("z"), Asc("e"), 0, Asc(Mid(blksize, 1, 1)), Asc(Mid(blksize, 2, 1)), Asc(Mid(blksize, 3, 1)), Asc(Mid(blksize, 4, 1)), Asc(Mid(blksize, 5, 1)), 0}
                     End If
 
                     listenerTrace1.SendTo(TFTP_Option, 0, TFTP_Option.Length, SocketFlags.None, ipeTinput)
@@ -604,9 +615,9 @@ transfer_end:
 
             filesize = New FileInfo(TxtFullO1.Text).Length
             Debug.Print("Filesize: " & Str(filesize) & " - crc32: " & GetCRC32(TxtFullO1.Text))
-            If (filesize) < (L_Transfer + 1) Then
+            If (filesize) < (L_Transfer) Then
 
-                Dim fsO As New FileStream(TxtFullO1.Text, FileMode.Open)
+                Dim fsO As New FileStream(TxtFullO1.Text, FileMode.Open, FileAccess.Read)
                 Dim filereaderG As New BinaryReader(fsO)
                 dataReceived = filereaderG.ReadBytes(fsO.Length)
                 filereaderG.Close()
@@ -631,7 +642,8 @@ transfer_end:
                 End If
                 percent6 = 0
                 Dim bl_block_list(blocknr) As Boolean
-                Dim block_before As Long = 1
+                ' No block comes before the first, so no ACK counts as a repeat yet.
+                Dim block_before As Long = -1
 
                 CRC32 = GetCRC32_bootarg(data_tosend)
                 Debug.Print("Memory CRC32: " & CRC32)
@@ -694,6 +706,7 @@ resend_block:
 
                             Debug.Print("Send Block Again " & Str(testblock) & " size: " & Str(testblock * L_Transfer) & "/" & Str(filesize) & " - Sourceport: " & Str(SrcP))
 
+                            Oacknr = 0
                             GoTo resend_block
 
                         End If

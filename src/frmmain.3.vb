@@ -75,6 +75,8 @@ Partial Public Class Frmmain
                 Return "0" + strCRC32
             ElseIf strCRC32.Length = 6 Then
                 Return "00" + strCRC32
+            Else
+                Return strCRC32.PadLeft(8, "0")
             End If
         Catch ex As Exception
             ' Any open or read error returns "", which matches no expected checksum, so the Check_
@@ -116,6 +118,8 @@ Partial Public Class Frmmain
             Return "0" + strCRC32
         ElseIf strCRC32.Length = 6 Then
             Return "00" + strCRC32
+        Else
+            Return strCRC32.PadLeft(8, "0")
         End If
     End Function
     ''' <summary>
@@ -412,7 +416,7 @@ Partial Public Class Frmmain
     ''' Closing the reader also closes the stream.
     ''' </summary>
     Public Function Read_part(ByVal file As String, ByVal start As Integer, ByVal lengte As Integer) As System.Array
-        Dim stream As FileStream = New FileStream(file, FileMode.Open)
+        Dim stream As FileStream = New FileStream(file, FileMode.Open, FileAccess.Read)
         Dim reader As BinaryReader = New BinaryReader(stream)
         stream.Position = start
         Dim achtergrond As System.Array = reader.ReadBytes(lengte)
