@@ -6,7 +6,8 @@ Partial Public Class Frmmain
     ''' <summary>
     ''' Runs the whole E2 install as one blocking sequence. Each block runs only when its Stap flag
     ''' is set and the console shows a prompt, then hands over to the next flag. Any GoTo to
-    ''' Flash_E2_exit, or a block that does not advance, skips everything after it.
+    ''' Flash_E2_exit, or a block that does not advance, skips everything after it, the success
+    ''' message included.
     ''' </summary>
     Private Sub Flash_E2()
 
@@ -48,7 +49,7 @@ Partial Public Class Frmmain
         If Not b_wait_ping And Stap(0) And b_Connected Then
             TxtStatus11.AppendText("Ping ServerIP ( " & TxtServerip.Text & " )...")
             TxtSerial.Refresh()
-            Serial_Write("ping " + TxtServerip.Text & vbLf)
+            Serial_Write("set serverip " & TxtServerip.Text & ";set ipaddr " & TxtIp.Text & ";ping " + TxtServerip.Text & vbLf)
             ' Waits for the console prompt before anything else is sent. DoEvents keeps the form
             ' responsive while waiting.
             While Not Prompt()
@@ -315,8 +316,8 @@ Flash_E2_step1:
         If Stap(7) And TxtSerial.Text.Contains("CRC32 for a0040000 ... a1ffffff") And b_Connected Then
             crc = Mid$(TxtSerial.Text, InStr(TxtSerial.Text, "==>") + 4, 8).ToUpper
             Debug.Print("CRC: " + crc)
-            ' Unlike the check before erasing, a mismatch here does not leave the sequence. The
-            ' boot settings are still written.
+            ' As before erasing, a mismatch leaves the sequence, so no boot settings point at the
+            ' image.
             If crc = CRC32 Then
                 Debug.Print("CRC check OK")
                 TxtStatus11.AppendText("CRC check OK  ==> " & crc & n)
@@ -324,6 +325,7 @@ Flash_E2_step1:
                 Debug.Print("CRC check Failed !!!")
                 TxtStatus11.AppendText("CRC check Failed !!!" & vbCrLf)
                 MsgBox("CRC check Failed !!!", MsgBoxStyle.Exclamation, Me.Text)
+                GoTo Flash_E2_exit
             End If
             TxtStatus11.Focus()
             While Not Prompt()
@@ -373,7 +375,11 @@ Flash_E2_step1:
             Stap(9) = True
         End If
 
-
+        If Not Stap(9) Then
+            TxtStatus11.AppendText(vbCrLf & "Install aborted" & vbCrLf)
+            MsgBox("Enigma2 Image not installed !!!", MsgBoxStyle.Exclamation, Me.Text)
+            GoTo Flash_E2_exit
+        End If
         b_start_transfer = False
         MsgBox("Enigma2 Image installed." & vbCrLf & "Press the 'boot' button or power off - power on your AT700", MsgBoxStyle.Information, Me.Text)
 
@@ -454,7 +460,7 @@ Flash_E2_exit:
         If Not b_wait_ping And Stap(0) And b_Connected Then
             TxtStatus12.AppendText("Ping ServerIP ( " & TxtServerip.Text & " )...")
             TxtSerial.Refresh()
-            Serial_Write("ping " + TxtServerip.Text & vbLf)
+            Serial_Write("set serverip " & TxtServerip.Text & ";set ipaddr " & TxtIp.Text & ";ping " + TxtServerip.Text & vbLf)
             While Not Prompt()
                 Application.DoEvents()
             End While
@@ -634,8 +640,8 @@ Flash_E2_exit:
         If Stap(7) And TxtSerial.Text.Contains("CRC32 for a0300000 ... a1ffffff") And b_Connected Then
             crc = Mid$(TxtSerial.Text, InStr(TxtSerial.Text, "==>") + 4, 8).ToUpper
             Debug.Print("CRC: " + crc)
-            ' As in the E2 install, a mismatch after writing is reported, but the boot settings
-            ' are still written.
+            ' As in the E2 install, a mismatch after writing leaves the sequence before the boot
+            ' settings.
             If crc = CRC32 Then
                 Debug.Print("CRC check OK")
                 TxtStatus12.AppendText("CRC check OK  ==> " & crc & n)
@@ -643,6 +649,7 @@ Flash_E2_exit:
                 Debug.Print("CRC check Failed !!!")
                 TxtStatus12.AppendText("CRC check Failed !!!" & vbCrLf)
                 MsgBox("CRC check Failed !!!", MsgBoxStyle.Exclamation, Me.Text)
+                GoTo Flash_Org_exit
             End If
             TxtStatus12.Focus()
             While Not Prompt()
@@ -687,7 +694,11 @@ Flash_E2_exit:
             Stap(9) = True
         End If
 
-
+        If Not Stap(9) Then
+            TxtStatus12.AppendText(vbCrLf & "Install aborted" & vbCrLf)
+            MsgBox("Original Image not installed !!!", MsgBoxStyle.Exclamation, Me.Text)
+            GoTo Flash_Org_exit
+        End If
         b_start_transfer = False
         MsgBox("Original Image installed." & vbCrLf & "Press the 'boot' button or power off - power on your AT700", MsgBoxStyle.Information, Me.Text)
 
@@ -758,7 +769,7 @@ Flash_Org_exit:
         If Not b_wait_ping And Stap(0) And b_Connected Then
             TxtStatus.AppendText("Ping ServerIP ( " & TxtServerip.Text & " )...")
             TxtSerial.Text = ""
-            Serial_Write("ping " + TxtServerip.Text & vbLf)
+            Serial_Write("set serverip " & TxtServerip.Text & ";set ipaddr " & TxtIp.Text & ";ping " + TxtServerip.Text & vbLf)
             While Not Prompt()
                 Application.DoEvents()
             End While
@@ -911,6 +922,7 @@ Flash_Org_exit:
             Else
                 TxtStatus.AppendText("CRC check Failed !!!" & vbCrLf)
                 MsgBox("CRC check Failed !!!", MsgBoxStyle.Exclamation, Me.Text)
+                GoTo Recovery_exit
             End If
             While Not Prompt()
                 Application.DoEvents()
@@ -940,6 +952,11 @@ Flash_Org_exit:
             Stap(9) = True
         End If
 
+        If Not Stap(9) Then
+            TxtStatus.AppendText(vbCrLf & "Install aborted" & vbCrLf)
+            MsgBox("Recovery image not installed !!!", MsgBoxStyle.Exclamation, Me.Text)
+            GoTo Recovery_exit
+        End If
         b_start_transfer = False
         MsgBox("Recovery image installed." & vbCrLf & "Press the 'boot' button or power off - power on your AT700", MsgBoxStyle.Information, Me.Text)
 

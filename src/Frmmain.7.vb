@@ -364,9 +364,9 @@ CmdBootdesc_Click_exit:
         GroupBox5.Enabled = True
         GroupBox6.Enabled = True
         GroupBox7.Enabled = True
-        GroupBox8.Enabled = False
-        GroupBox10.Enabled = False
-        GroupBox14.Enabled = False
+        GroupBox8.Enabled = True
+        GroupBox10.Enabled = True
+        GroupBox14.Enabled = True
         b_start_transfer = False
 
         CmdDefault.Enabled = True

@@ -58,11 +58,11 @@ Partial Public Class Frmmain
         TxtStatus2.Text = ""
         TxtSerial.Text = ""
 
-        ' The ping runs first. b_wait_ping records success, so the address setup below runs in the
-        ' same click.
+        ' The ping runs first, once the box has its own and the server's address. b_wait_ping
+        ' records success, so the address setup below runs in the same click.
         If b_wait_ping = False And Stap(0) And b_Connected = True Then
             TxtStatus2.AppendText("Ping ServerIP ( " & TxtServerip.Text & " )...")
-            Serial_Write("ping " & TxtServerip.Text & vbLf)
+            Serial_Write("set serverip " & TxtServerip.Text & ";set ipaddr " & TxtIp.Text & ";ping " & TxtServerip.Text & vbLf)
             Do Until Prompt() = True
                 Application.DoEvents()
             Loop
@@ -270,7 +270,7 @@ B_G1:
             TxtStatus2.AppendText(vbTab & vbTab & "Done" & vbNewLine)
         End If
 
-        ' A mismatch here is reported, but protect on and the bootcmd choice still follow.
+        ' A mismatch here ends the install before protect on and the bootcmd choice.
         If Stap(8) And TxtSerial.Text.Contains("CRC32 for a0030000 ...") And b_Connected = True Then
             crc = Mid(TxtSerial.Text, InStr(TxtSerial.Text, "==>") + 4, 8).ToUpper
             Debug.Print("CRC: " & crc)
@@ -281,6 +281,7 @@ B_G1:
                 Debug.Print("CRC check Failed !!!")
                 TxtStatus2.AppendText("CRC check Failed !!!" & vbNewLine)
                 MsgBox("CRC check Failed !!!", MsgBoxStyle.Exclamation, Me.Text)
+                GoTo EndMiniInstall
             End If
             Do Until Prompt() = True
                 Application.DoEvents()
@@ -302,6 +303,11 @@ B_G1:
             Stap(10) = True
         End If
 
+        If Not Stap(10) Then
+            TxtStatus2.AppendText(vbNewLine & "Install aborted" & vbNewLine)
+            MsgBox("Mini U-boot not installed !!!", MsgBoxStyle.Exclamation, Me.Text)
+            GoTo EndMiniInstall
+        End If
         b_start_transfer = False
 
         ' Yes boots from a0030000, where the image was just copied. No boots from a0040000. Either
@@ -470,10 +476,11 @@ EndMiniInstall:
                 End If
 
                 ' A USB load is only recognised when U-Boot reports exactly 327680 bytes
-                ' (0x50000). That is also the length checked by the CRC at a4000000, so the file
-                ' on the stick must be that size.
+                ' (0x50000). That is also the length checked by the CRC at a4000000, so a file of
+                ' another size, like a failed load, ends the wait on the prompt and fails the checks
+                ' below.
                 Do Until TxtSerial.Text.Contains("Bytes transferred") Or
-                    TxtSerial.Text.Contains("327680 bytes read")
+                    TxtSerial.Text.Contains("327680 bytes read") Or Prompt()
 
                     Application.DoEvents()
 
@@ -582,6 +589,11 @@ B_G1:
             Stap(5) = True
         End If
 
+        If Not Stap(5) Then
+            TxtStatus3.AppendText(vbNewLine & "Install aborted" & vbNewLine)
+            MsgBox("Maxi U-boot not installed !!!", MsgBoxStyle.Exclamation, Me.Text)
+            GoTo EndMaxiInstall
+        End If
         Thread.Sleep(4000)
         b_start_transfer = False
         MsgBox("Maxi U-boot installed." + vbNewLine + _

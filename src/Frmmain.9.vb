@@ -107,8 +107,9 @@ wait_for_prompt:
       End If
 
       ' Ends on the TFTP summary or the fatload byte count. 589824 is 0x90000, the same length the
-      ' crc command checks, so a USB file of any other size keeps this loop running.
-      Do Until TxtSerial.Text.Contains("Bytes transferred") Or TxtSerial.Text.Contains("589824 bytes read")
+      ' crc command checks, so a USB file of any other size, like a failed load, ends it on the
+      ' prompt and fails the checks below.
+      Do Until TxtSerial.Text.Contains("Bytes transferred") Or TxtSerial.Text.Contains("589824 bytes read") Or Prompt()
         Application.DoEvents()
         ' A source port below 1024 restarts the upload. old_SrcP makes each low port trigger only
         ' one restart.
@@ -204,9 +205,9 @@ wait_for_prompt:
         Dim verschil As System.TimeSpan = nieuwe.Subtract(Tijd)
         Dim verschilinseconden As Double = verschil.TotalSeconds
         If CDbl(verschilinseconden.ToString()) > 15 Then
-          TxtStatus3.AppendText(vbTab & vbTab & "Installing U-boot failed" & vbNewLine)
+          TxtStatus4.AppendText(vbTab & vbTab & "Installing U-boot failed" & vbNewLine)
           MsgBox("Original U-boot installed failed !!!" & vbNewLine & TxtSerial.Text, MsgBoxStyle.Exclamation, Text)
-          TxtStatus3.AppendText(vbNewLine & "End installing Original U-boot" & vbNewLine)
+          TxtStatus4.AppendText(vbNewLine & "End installing Original U-boot" & vbNewLine)
           GoTo Error_end
         End If
       Loop
@@ -216,6 +217,11 @@ wait_for_prompt:
       Stap(5) = True
     End If
 
+    If Not Stap(5) Then
+      TxtStatus4.AppendText(vbNewLine & "Install aborted" & vbNewLine)
+      MsgBox("Original U-boot 1.1.2 not installed !!!", MsgBoxStyle.Exclamation, Text)
+      GoTo Error_end
+    End If
     Threading.Thread.Sleep(4000)
 
     b_start_transfer = False

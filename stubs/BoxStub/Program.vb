@@ -430,6 +430,7 @@ Module Program
 
             Case "ping"
                 If a.Count < 2 Then Usage("ping host") : Return
+                If GetEnv("ipaddr") Is Nothing Then Out("*** ERROR: `ipaddr' not set" & vbLf) : Return
                 Dim alive = False
                 Try
                     Using p As New Ping()

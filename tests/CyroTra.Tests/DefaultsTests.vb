@@ -82,6 +82,7 @@ Public Class DefaultsTests
         ' The job ends once saveenv has answered, not on the prompt before it.
         StringAssert.Contains("Saving Environment", form.TxtSerial.Text)
         StringAssert.Contains("default=1", Ask(form, "printenv default"))
+        Assert.IsTrue(form.GroupBox8.Enabled And form.GroupBox10.Enabled And form.GroupBox14.Enabled)
         form.RadioButton2.Checked = True
         form.CmdDefault.PerformClick()
         StringAssert.Contains("default=9", Ask(form, "printenv default"))

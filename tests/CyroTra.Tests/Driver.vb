@@ -81,6 +81,10 @@ Module Driver
         Return GetType(CyroTra.Frmmain).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form)
     End Function
 
+    Public Sub SetField(ByVal form As CyroTra.Frmmain, ByVal name As String, ByVal value As Object)
+        GetType(CyroTra.Frmmain).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, value)
+    End Sub
+
     Public Function Run(ByVal form As CyroTra.Frmmain, ByVal name As String, ParamArray args() As Object) As Object
         Return GetType(CyroTra.Frmmain).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(form, args)
     End Function

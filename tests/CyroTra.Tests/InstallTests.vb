@@ -85,6 +85,8 @@ Public Class InstallTests
         ' The Mini tab opens once another job has run.
         ShowTab(form, form.TabPage2)
         form.CmdSetBoottimeout.PerformClick()
+        ' A box without an address of its own yet gets one before the ping.
+        Ask(form, "setenv ipaddr")
         ShowTab(form, form.TabPage3)
         form.CmdMiniInstall.PerformClick()
         StringAssert.EndsWith("End installing Mini U-boot" & vbLf, form.TxtStatus2.Text.Replace(vbCr, ""))
@@ -144,9 +146,12 @@ Public Class InstallTests
     <Test>
     Public Sub Maxi_uboot_flasher_loads_from_the_USB_stick()
         Connect()
-        File.Copy(Side("uflasherHDbox.app"), Path.Combine(box.Usb, "uflasherHDbox.app"))
         form.ChkUSBmaxi.Checked = True
         ShowTab(form, form.TabPage4)
+        ' A stick without the file ends the load on the prompt, and the install with a message.
+        form.CmdMaxiInstall.PerformClick()
+        StringAssert.Contains("Upload Failed", Messages.Last())
+        File.Copy(Side("uflasherHDbox.app"), Path.Combine(box.Usb, "uflasherHDbox.app"))
         form.CmdMaxiInstall.PerformClick()
         StringAssert.Contains("CRC check OK", form.TxtStatus3.Text)
         StringAssert.EndsWith("End installing Maxi U-boot" & vbLf, form.TxtStatus3.Text.Replace(vbCr, ""))
@@ -189,6 +194,61 @@ Public Class InstallTests
         StringAssert.Contains("Original Image installed.", Messages.Last())
         Assert.AreEqual(form.GetCRC32(Path.Combine(Images, "orig.img")), FlashCrc("a0300000", "1d00000"))
         StringAssert.Contains("default=0", Ask(form, "printenv default"))
+    End Sub
+
+    <Test>
+    Public Sub An_install_cut_off_from_the_box_is_not_reported_as_installed()
+        Connect()
+        ' As when the TFTP server could not start.
+        SetField(form, "b_Connected", False)
+        Flash(6, Path.Combine(Images, "e2.img"))
+        StringAssert.Contains("Enigma2 Image not installed", Messages.Last())
+        StringAssert.EndsWith("Install aborted" & vbLf, form.TxtStatus11.Text.Replace(vbCr, ""))
+    End Sub
+
+    ''' <summary>
+    ''' Fetches fileMini as the box's TFTP client does, but answers the first full block 2 with ack 1
+    ''' again and holds back its ack of the block sent again for a second. Gives the blocks got as
+    ''' "number:length", with "early" where a block came before that ack.
+    ''' </summary>
+    Private Shared Function Fetch() As List(Of String)
+        Dim got As New List(Of String)
+        Using peer As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            peer.Client.ReceiveTimeout = 3000
+            peer.Send({0, 1, 102, 0, 111, 99, 116, 101, 116, 0}, 10, "127.0.0.1", 69)
+            Dim from As New IPEndPoint(IPAddress.Any, 0)
+            Dim length As Integer = 512
+            Try
+                Do While length = 512
+                    Dim data() As Byte = peer.Receive(from)
+                    Dim block As Integer = data(2) * 256 + data(3)
+                    length = data.Length - 4
+                    got.Add(block & ":" & length)
+                    Dim copies As Integer = got.FindAll(Function(g) g = "2:512").Count
+                    If block = 2 And copies = 1 Then block = 1
+                    If block = 2 And copies = 2 AndAlso peer.Client.Poll(1000000, SelectMode.SelectRead) Then got.Add("early")
+                    peer.Send({0, 4, 0, CByte(block)}, 4, from)
+                Loop
+            Catch ex As SocketException
+            End Try
+        End Using
+        Return got
+    End Function
+
+    <Test>
+    Public Sub TFTP_blocks_wait_for_their_own_ack_and_a_full_last_block_is_followed_by_an_empty_one()
+        Connect()
+        Dim blocks As String = Path.Combine(Images, "blocks.bin")
+        SetField(form, "b_miniInstall", True)
+        SetField(form, "fileMini", blocks)
+        For Each size As Integer In {512, 1024}
+            File.WriteAllBytes(blocks, New Byte(size - 1) {})
+            Dim got As List(Of String) = Nothing
+            Dim client As New Threading.Thread(Sub() got = Fetch())
+            client.Start()
+            Pump(Function() Not client.IsAlive)
+            Assert.AreEqual(If(size = 512, {"1:512", "2:0"}, {"1:512", "2:512", "2:512", "3:0"}), got.ToArray(), String.Join(" ", got))
+        Next
     End Sub
 
     <Test>
