@@ -10,8 +10,10 @@ Partial Public Class Frmmain
         TxtStatus1.Text = ""
         TxtStatus2.Text = ""
         TxtStatus3.Text = ""
-        TxtStatus3.Text = ""
+        TxtStatus4.Text = ""
         TxtStatus11.Text = ""
+        TxtStatus12.Text = ""
+        TxtStatus13.Text = ""
         TxtStatus.AppendText("Wait for Serial connection....")
         TxtStatus1.AppendText("Wait for Serial connection....")
         TxtStatus2.AppendText("Wait for Serial connection....")
@@ -122,16 +124,22 @@ Partial Public Class Frmmain
 
         tt = Nothing
         Do While B_Serial_open = True
-            If B_atc1000 = True Then
-                If client.Connected Then
-                    ' Read blocks until data arrives; a closed connection returns 0 bytes and so
-                    ' an empty string. readBuffer must hold at least 255 bytes.
-                    TotalBytes = client.GetStream.Read(readBuffer, 0, 255)
-                    tt = System.Text.Encoding.ASCII.GetString(readBuffer, 0, TotalBytes)
+            ' A lost port or connection makes the read throw; that ends this thread, not the program.
+            Try
+                If B_atc1000 = True Then
+                    If client.Connected Then
+                        ' Read blocks until data arrives; a closed connection returns 0 bytes and so
+                        ' an empty string. readBuffer must hold at least 255 bytes.
+                        TotalBytes = client.GetStream.Read(readBuffer, 0, 255)
+                        tt = System.Text.Encoding.ASCII.GetString(readBuffer, 0, TotalBytes)
+                    End If
+                Else
+                    tt = Serial.ReadExisting()
                 End If
-            Else
-                tt = Serial.ReadExisting()
-            End If
+            Catch ex As Exception
+                Debug_log(ex.Message)
+                Exit Do
+            End Try
 
             Me.setText(tt)
 
@@ -412,6 +420,8 @@ Partial Public Class Frmmain
         TextBox4.Text = ""
         TextBox5.Text = ""
         Dim P_count = 0
+        ' A box that does not answer ends the waits 10 seconds after the read began.
+        Dim Wait_end As Date = Now.AddSeconds(10)
 read_ip:
         B_readIp = True
         P_count += 1
@@ -421,8 +431,8 @@ read_ip:
         Serial_Write("printenv ipaddr" + Chr(10))
         ' DoEvents keeps the UI thread pumping messages. Without it, the receive thread's Invoke
         ' in setText could never run, the text box would stay empty, and this loop would never
-        ' end. The loop returns only once a prompt shows at the end of TxtSerial.
-        While Prompt() = False
+        ' end. The loop returns once a prompt shows at the end of TxtSerial, or at Wait_end.
+        While Prompt() = False And Now < Wait_end
             Application.DoEvents()
         End While
         ' Retries while no address was parsed. P_count runs 1 to 5, so printenv ipaddr is sent at
@@ -431,7 +441,7 @@ read_ip:
         TxtSerial.Text = ""
         B_readMac = True
         Serial_Write("printenv ethaddr" & Chr(10))
-        While Prompt() = False
+        While Prompt() = False And Now < Wait_end
             Application.DoEvents()
         End While
 
@@ -440,21 +450,21 @@ read_ip:
             TxtSerial.Text = ""
             B_readGateway = True
             Serial_Write("printenv gatewayip" + Chr(10))
-            While Prompt() = False
+            While Prompt() = False And Now < Wait_end
                 Application.DoEvents()
             End While
         End If
         TxtSerial.Text = ""
         B_readServer = True
         Serial_Write("printenv serverip" + Chr(10))
-        While Prompt() = False
+        While Prompt() = False And Now < Wait_end
             Application.DoEvents()
         End While
         If b_AT700_org = False Then
             TxtSerial.Text = ""
             B_readSubm = True
             Serial_Write("printenv netmask" + Chr(10))
-            While Prompt() = False
+            While Prompt() = False And Now < Wait_end
                 Application.DoEvents()
             End While
 
@@ -664,13 +674,13 @@ read_ip:
     End Sub
 
     Private Function checksum(ByVal chkbyte() As Byte) As Byte
-        ' Only bytes 1 to 3 are used; byte 0 is ignored. The top two bits of the sum are folded
-        ' into the sum, then six bits are kept and 32 is added, so the result is always 32 to 95.
-        ' Example: 16+32+48=96, top bits give 1, 97 And 63=33, result 65.
-        Dim chk As Byte = CByte(chkbyte(1) + chkbyte(2)) + chkbyte(3)
+        ' Only bytes 1 to 3 are used; byte 0 is ignored. The top two bits of the sum, which wraps
+        ' at 256, are folded into the sum, then six bits are kept and 32 is added, so the result
+        ' is always 32 to 95. Example: 16+32+48=96, top bits give 1, 97 And 63=33, result 65.
+        Dim chk As Byte = (CInt(chkbyte(1)) + chkbyte(2) + chkbyte(3)) And 255
         Dim chk2 As Byte = chk And 192
         chk2 = chk2 / 64
-        chk2 = chk + chk2
+        chk2 = (CInt(chk) + chk2) And 255
         chk2 = chk2 And 63
         Return chk2 + 32
     End Function
@@ -679,9 +689,15 @@ read_ip:
         Debug_log("Start Tftp listener thread")
         Dim localEndPointTrace As New IPEndPoint(IPAddress.Any, 69)
         ' A raw socket needs administrator rights on Windows; without them, creating or binding it
-        ' throws. Port 69 is the standard TFTP port.
-        listenerTrace = New Socket(AddressFamily.InterNetwork, SocketType.Raw, ProtocolType.Udp)
-        listenerTrace.Bind(localEndPointTrace)
+        ' throws, which is reported and leaves b_Connected unset. Port 69 is the standard TFTP port.
+        Try
+            listenerTrace = New Socket(AddressFamily.InterNetwork, SocketType.Raw, ProtocolType.Udp)
+            listenerTrace.Bind(localEndPointTrace)
+        Catch ex As Exception
+            Debug_log(ex.Message)
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, Me.Text)
+            Exit Sub
+        End Try
         b_Connected = True
         ThreadTrace = New System.Threading.Thread(AddressOf receive)
         ThreadTrace.IsBackground = True

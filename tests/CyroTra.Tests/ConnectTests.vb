@@ -81,6 +81,12 @@ Public Class ConnectTests
         Assert.AreEqual("127.0.0.9", form.TextBox4.Text)
         Assert.AreEqual("127.0.0.1", form.TextBox3.Text)
         Assert.AreEqual("00:1A:2B:3C:4D:5E", form.TextBox1.Text)
+        ' A box that stops answering ends the read after its time-out, with the group usable again.
+        Process.Start("pkill", "-STOP -f ""BoxStub.exe " & box.Port & " """).WaitForExit()
+        form.CmdRead.PerformClick()
+        Process.Start("pkill", "-CONT -f ""BoxStub.exe " & box.Port & " """).WaitForExit()
+        Assert.AreEqual("", form.TextBox5.Text)
+        Assert.IsTrue(form.GroupBox8.Enabled)
     End Sub
 
     <Test>

@@ -88,21 +88,10 @@ Public Class SettingsTests
 
     <Test>
     Public Sub Exit_while_connected_saves_the_settings_and_ends_the_program()
-        Dim dir As String = Path.GetDirectoryName(GetType(CyroTra.Frmmain).Assembly.Location)
-        Dim ini As String = Path.Combine(dir, "CyroTra.ini")
-        Dim log As String = Path.Combine(dir, "CyroTra.log")
+        Dim ini As String = Path.Combine(Dir, "CyroTra.ini")
         Using box As New Box(serial:=True)
-            File.Copy(Side("CyroTra.ini"), ini, True)
-            File.Delete(log)
-            Dim program As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(dir, "CyroTra.exe") & """") With {.UseShellExecute = False})
+            Dim program As Process = Connected("mono", Exe, "printenv netmask")
             Try
-                Click("Connect")
-                ' The box settings are read once the last of them, the netmask, is asked for. The
-                ' message boxes on the install files, which are missing here, are closed on the way.
-                Dim stopAt As DateTime = Now.AddSeconds(30)
-                Do Until (File.Exists(log) AndAlso File.ReadAllText(log).Contains("printenv netmask")) Or Now > stopAt
-                    Click("OK", 0)
-                Loop
                 Click("Exit")
                 Assert.IsTrue(program.WaitForExit(20000), "the program did not end")
                 StringAssert.Contains("port=/dev/ttyUSB" & box.Port, File.ReadAllText(ini))
@@ -113,6 +102,55 @@ Public Class SettingsTests
             End Try
         End Using
     End Sub
+
+    <Test>
+    Public Sub A_lost_serial_port_ends_the_console_and_not_the_program()
+        Using box As New Box(serial:=True)
+            Dim program As Process = Connected("mono", Exe, "printenv netmask")
+            Try
+                Process.Start("pkill", "-f ""link=/dev/ttyUSB" & box.Port & ",""").WaitForExit()
+                Threading.Thread.Sleep(5000)
+                Assert.IsFalse(program.HasExited, "the program ended")
+            Finally
+                If Not program.HasExited Then program.Kill()
+            End Try
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub Connect_without_the_right_to_a_raw_socket_keeps_the_program_running()
+        Using box As New Box()
+            ' As a user without administrator rights: no raw sockets.
+            Dim program As Process = Connected("setpriv", "--bounding-set -net_raw mono " & Exe, "Start Tftp listener thread")
+            Try
+                Threading.Thread.Sleep(3000)
+                Assert.IsFalse(program.HasExited, "the program ended")
+            Finally
+                If Not program.HasExited Then program.Kill()
+            End Try
+        End Using
+    End Sub
+
+    Private Shared ReadOnly Dir As String = Path.GetDirectoryName(GetType(CyroTra.Frmmain).Assembly.Location)
+    Private Shared ReadOnly Exe As String = """" & Path.Combine(Dir, "CyroTra.exe") & """"
+
+    ''' <summary>
+    ''' Starts the program as its own process with the box's settings, clicks Connect and waits
+    ''' until the log shows the text, e.g. "printenv netmask", the last of the box settings read.
+    ''' The message boxes on the install files, which are missing here, are closed on the way.
+    ''' </summary>
+    Private Shared Function Connected(ByVal command As String, ByVal args As String, ByVal until As String) As Process
+        Dim log As String = Path.Combine(Dir, "CyroTra.log")
+        File.Copy(Side("CyroTra.ini"), Path.Combine(Dir, "CyroTra.ini"), True)
+        File.Delete(log)
+        Dim program As Process = Process.Start(New ProcessStartInfo(command, args) With {.UseShellExecute = False})
+        Click("Connect")
+        Dim stopAt As DateTime = Now.AddSeconds(30)
+        Do Until (File.Exists(log) AndAlso File.ReadAllText(log).Contains(until)) Or program.HasExited Or Now > stopAt
+            Click("OK", 0)
+        Loop
+        Return program
+    End Function
 
     ''' <summary>Clicks the button of that caption once it shows: Mono gives each control an X window named by its caption.</summary>
     Private Shared Sub Click(ByVal caption As String, Optional ByVal seconds As Integer = 30)
