@@ -9,10 +9,6 @@ Partial Public Class Frmmain
     ' Relays from the receive and TFTP threads to the UI thread.
     Delegate Sub DelegateTrace(ByVal value As Integer)
     Delegate Sub DelegateTrace1(ByVal text As String)
-    Delegate Sub DelegateTrace2(ByVal value As Integer)
-    Delegate Sub DelegateTrace3(ByVal value As Integer)
-    Delegate Sub DelegateTrace5(ByVal value As Integer)
-    Delegate Sub DelegateTrace6(ByVal value As Integer)
 
     Dim B_Pauze_log As Boolean
     Dim B_Serial_open As Boolean
@@ -229,35 +225,6 @@ Partial Public Class Frmmain
         ReDim bootargs_Chk(65535)
         BitConverter.GetBytes(Convert.ToUInt32(GetCRC32_bootarg(data), 16)).CopyTo(bootargs_Chk, 0)
         data.CopyTo(bootargs_Chk, 4)
-    End Sub
-
-    ' Each relay runs its upload again, now on the UI thread.
-    Private Sub a(ByVal value As Integer)
-        Bevestig()
-    End Sub
-
-    Private Sub c(ByVal value As Integer)
-        Bevestig_AT700()
-    End Sub
-
-    Private Sub WriteEvent2(ByVal value As Integer)
-        Bevestig_mini()
-    End Sub
-
-    Private Sub WriteEvent3(ByVal value As Integer)
-        Bevestig_maxi()
-    End Sub
-
-    Private Sub Label19_Trace(ByVal value As Integer)
-        Bevestig_original()
-    End Sub
-
-    Private Sub Label21_Trace(ByVal value As Integer)
-        Bevestig_E2flash()
-    End Sub
-
-    Private Sub Label25_Trace(ByVal value As Integer)
-        Bevestig_Orgflash()
     End Sub
 
     ''' <summary>

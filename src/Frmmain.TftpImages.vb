@@ -14,7 +14,7 @@ Partial Public Class Frmmain
     Private Sub Bevestig_original()
         'Bootfile
         If Label19.InvokeRequired Then
-            Dim DBD As New DelegateTrace3(AddressOf Label19_Trace)
+            Dim DBD As New DelegateTrace(AddressOf Bevestig_original)
             Label19.Invoke(DBD, percent3)
         Else
 
@@ -292,7 +292,7 @@ transfer_end:
     Private Sub Bevestig_E2flash()
 
         If Label21.InvokeRequired Then
-            Dim DBE As New DelegateTrace6(AddressOf Label21_Trace)
+            Dim DBE As New DelegateTrace(AddressOf Bevestig_E2flash)
             Label21.Invoke(DBE, percent5)
         Else
 
@@ -523,7 +523,7 @@ transfer_end:
     Private Sub Bevestig_Orgflash()
 
         If Label25.InvokeRequired Then
-            Dim DBO As New DelegateTrace6(AddressOf Label25_Trace)
+            Dim DBO As New DelegateTrace(AddressOf Bevestig_Orgflash)
             Label25.Invoke(DBO, percent6)
         Else
 

@@ -30,10 +30,10 @@ Partial Public Class Frmmain
 
 
 
-        ' Called off the UI thread, this only hands percent to a via Invoke and uploads nothing
-        ' here. The upload itself runs on the UI thread.
+        ' Called off the UI thread, this only runs itself again on the UI thread through Invoke and
+        ' uploads nothing here. The upload itself runs on the UI thread.
         If Label6.InvokeRequired Then '--- If-opdracht om cross-thread-voorval te omzeilen'
-            Dim del As New DelegateTrace(AddressOf a)
+            Dim del As New DelegateTrace(AddressOf Bevestig)
             Label6.Invoke(del, percent)
         Else
             '--- Variable deklaraties ---'
@@ -257,7 +257,7 @@ LabelExit:
 
 
         If Label20.InvokeRequired Then '--- If-opdracht om cross-thread-voorval te omzeilen'
-            Dim del As New DelegateTrace5(AddressOf c)
+            Dim del As New DelegateTrace(AddressOf Bevestig_AT700)
             Label20.Invoke(del, percent4)
         Else
             '--- Variable deklaraties ---'

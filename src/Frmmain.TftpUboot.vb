@@ -16,10 +16,10 @@ Partial Public Class Frmmain
 
     Private Sub Bevestig_mini()
 
-        ' Off the UI thread this only passes percent1 to WriteEvent2. The transfer itself runs
+        ' Off the UI thread this only runs itself again through Invoke. The transfer itself runs
         ' only on the UI thread, since it reads and writes controls.
         If Me.Label15.InvokeRequired Then
-            Dim d As New DelegateTrace2(AddressOf WriteEvent2)
+            Dim d As New DelegateTrace(AddressOf Bevestig_mini)
             Me.Label15.Invoke(d, New Object() {percent1})
 
         Else
@@ -248,7 +248,7 @@ refreshnr:
     Private Sub Bevestig_maxi()
 
         If Me.Label17.InvokeRequired Then
-            Dim d As New DelegateTrace3(AddressOf WriteEvent3)
+            Dim d As New DelegateTrace(AddressOf Bevestig_maxi)
             Me.Label17.Invoke(d, New Object() {percent2})
 
         Else
