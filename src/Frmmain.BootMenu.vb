@@ -92,7 +92,7 @@ Partial Public Class Frmmain
             Dim tempstr As String
 
             strAr = CustomBootargs.Split(CChar(vbCr))
-            max_bootdesc = CInt(strAr.Count) - 1
+            max_bootdesc = strAr.Count - 1
             ' utemp is resized to the line count, so a custom file is not held to the 51 slots of
             ' the fixed layout.
             ReDim utemp(max_bootdesc)

@@ -576,7 +576,7 @@ B_G1:
                 Thread.Sleep(200)
                 ' The install is abandoned 15 seconds after bootm was sent, measured from
                 ' startinstall.
-                If Now.Subtract(startinstall).TotalSeconds.ToString() > 15 Then
+                If Now.Subtract(startinstall).TotalSeconds > 15 Then
                     TxtStatus3.AppendText(vbTab & vbTab & "Installing U-boot failed" & vbNewLine)
                     MsgBox("Maxi U-boot installed failed !!!" & vbNewLine & TxtSerial.Text, MsgBoxStyle.Exclamation, Me.Text)
                     TxtStatus3.AppendText(vbNewLine & "End installing Maxi U-boot" & vbNewLine)

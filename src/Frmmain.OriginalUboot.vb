@@ -204,7 +204,7 @@ wait_for_prompt:
         Dim nieuwe As DateTime = Now
         Dim verschil As System.TimeSpan = nieuwe.Subtract(Tijd)
         Dim verschilinseconden As Double = verschil.TotalSeconds
-        If CDbl(verschilinseconden.ToString()) > 15 Then
+        If verschilinseconden > 15 Then
           TxtStatus4.AppendText(vbTab & vbTab & "Installing U-boot failed" & vbNewLine)
           MsgBox("Original U-boot installed failed !!!" & vbNewLine & TxtSerial.Text, MsgBoxStyle.Exclamation, Text)
           TxtStatus4.AppendText(vbNewLine & "End installing Original U-boot" & vbNewLine)

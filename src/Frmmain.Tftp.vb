@@ -251,11 +251,11 @@ Partial Public Class Frmmain
                         Dim po1 As String = Trim(Str(mes(20)))
                         Dim po2 As String = Trim(Str(mes(21)))
                         ' Each byte is padded to two hex digits, e.g. bytes 8D 0B give "8D0B", port 36107.
-                        Dim po3 As String = Hex(po1).ToString.PadLeft(2, "0") & Hex(po2).ToString.PadLeft(2, "0")
+                        Dim po3 As String = Hex(po1).PadLeft(2, "0") & Hex(po2).PadLeft(2, "0")
                         SrcP = CInt("&h" & po3)
                         po1 = Trim(Str(mes(22)))
                         po2 = Trim(Str(mes(23)))
-                        po3 = Hex(po1).ToString.PadLeft(2, "0") & Hex(po2).ToString.PadLeft(2, "0")
+                        po3 = Hex(po1).PadLeft(2, "0") & Hex(po2).PadLeft(2, "0")
                         DstP = CInt("&h" & po3)
                     End If
                     Dim matches As String = ""
@@ -284,7 +284,7 @@ Partial Public Class Frmmain
                         ' request.
                         Dim po1 As String = Trim(Str(mes(28)))
                         Dim po2 As String = Trim(Str(mes(29)))
-                        Dim po3 As String = Hex(po1).ToString & Hex(po2).ToString
+                        Dim po3 As String = Hex(po1) & Hex(po2)
                         Debug.Print("Source port: " & Str(SrcP) & " - Destination port: " & Str(DstP))
                         Debug.Print(matches)
                         If (po3 = "01") And (Not b_send) Then
@@ -375,13 +375,13 @@ Partial Public Class Frmmain
                                 ' or UDP header in front.
                                 Dim po1 As String = Trim(Str(mes(0)))
                                 Dim po2 As String = Trim(Str(mes(1)))
-                                Dim po3 As String = Hex(po1).ToString & Hex(po2).ToString
+                                Dim po3 As String = Hex(po1) & Hex(po2)
                                 If po3 = "04" Then
                                     po1 = Trim(Str(mes(2)))
                                     po2 = Trim(Str(mes(3)))
                                     ' The block number is padded to four hex digits, e.g. bytes 01
                                     ' 2C give "012C", block 300.
-                                    po3 = Hex(po1).ToString.PadLeft(2, "0") & Hex(po2).ToString.PadLeft(2, "0")
+                                    po3 = Hex(po1).PadLeft(2, "0") & Hex(po2).PadLeft(2, "0")
                                     Oacknr = CInt("&h" & po3)
 
                                 End If
@@ -389,7 +389,7 @@ Partial Public Class Frmmain
                                 If po3 = "05" Then
                                     po1 = Trim(Str(mes(2)))
                                     po2 = Trim(Str(mes(3)))
-                                    po3 = Hex(po1).ToString.PadLeft(2, "0") & Hex(po2).ToString.PadLeft(2, "0")
+                                    po3 = Hex(po1).PadLeft(2, "0") & Hex(po2).PadLeft(2, "0")
                                     ' Bytes 2 and 3 of an error reply hold the TFTP error code.
                                     Debug.Print("ERROR: " & Str((Int("&h" & po3))))
 

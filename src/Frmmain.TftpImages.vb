@@ -182,7 +182,7 @@ Partial Public Class Frmmain
                     '*********** Number to Byte ************
                     'https://www.codeproject.com/Tips/304039/Convert-Integer-to-Byte
 
-                    hexb = Hex(testblock).ToString.PadLeft(4, "0")
+                    hexb = Hex(testblock).PadLeft(4, "0")
                     ' The block number goes as two bytes, high byte first, taken from its
                     ' four-digit hex form: block 300 becomes "012C", sent as 0x01, 0x2C.
                     dataReceived(0) = &H0
@@ -204,7 +204,7 @@ resend_block:
                     While Oacknr <> testblock
                         My.Application.DoEvents()
                         Dim ET As TimeSpan = Now.Subtract(start_time)
-                        If CDbl(ET.TotalSeconds.ToString) > 10 Then
+                        If ET.TotalSeconds > 10 Then
                             B_Timeout = True
                         End If
                         If (b_send = False) Or (B_Timeout = True) Then
@@ -258,7 +258,7 @@ continue_loop:
                 ' packet and ends the transfer. For example, 2048 bytes at 512 sends blocks 1 to 4
                 ' full, then an empty block 5. Otherwise nothing more is sent.
                 If dataReceived.Length = L_Transfer + 4 Then
-                    hexb = Hex(testblock).ToString.PadLeft(4, "0")
+                    hexb = Hex(testblock).PadLeft(4, "0")
                     blockarray(0) = &H0
                     blockarray(1) = &H3
                     blockarray(2) = Int("&h" & Mid(hexb, 1, 2))
@@ -268,7 +268,7 @@ continue_loop:
                     Debug.Print("Send ACK " & Str(testblock) & " - " & hexb)
                     Debug.Print("Using Port: " & Str(SrcP))
                 Else
-                    hexb = Hex(testblock - 1).ToString.PadLeft(4, "0")
+                    hexb = Hex(testblock - 1).PadLeft(4, "0")
                     Debug.Print("Send ACK " & Str(testblock - 1) & " - " & hexb)
                     Debug.Print("Using Port: " & Str(SrcP))
                 End If
@@ -433,7 +433,7 @@ transfer_end:
                     '*********** Number to Byte ************
                     'https://www.codeproject.com/Tips/304039/Convert-Integer-to-Byte
 
-                    hexb = Hex(testblock).ToString.PadLeft(4, "0")
+                    hexb = Hex(testblock).PadLeft(4, "0")
                     dataReceived(0) = &H0
                     dataReceived(1) = &H3
                     dataReceived(2) = Int("&h" & Mid(hexb, 1, 2))
@@ -449,7 +449,7 @@ resend_block:
                         My.Application.DoEvents()
                         Dim ET As TimeSpan = Now.Subtract(start_time)
                         ' Each wait restarts at the latest send, as in the bootfile transfer.
-                        If CDbl(ET.TotalSeconds.ToString) > 65 Then
+                        If ET.TotalSeconds > 65 Then
                             B_Timeout = True
                         End If
                         If (b_send = False) Or (B_Timeout = True) Then
@@ -491,7 +491,7 @@ continue_loop:
                 ' The same end rule as above applies: an empty block blocknr + 1 follows a full
                 ' last block.
                 If dataReceived.Length = L_Transfer + 4 Then
-                    hexb = Hex(testblock).ToString.PadLeft(4, "0")
+                    hexb = Hex(testblock).PadLeft(4, "0")
                     blockarray(0) = &H0
                     blockarray(1) = &H3
                     blockarray(2) = Int("&h" & Mid(hexb, 1, 2))
@@ -501,7 +501,7 @@ continue_loop:
                     Debug.Print("Send ACK " & Str(testblock) & " - " & hexb)
                     Debug.Print("Using Port: " & Str(SrcP))
                 Else
-                    hexb = Hex(testblock - 1).ToString.PadLeft(4, "0")
+                    hexb = Hex(testblock - 1).PadLeft(4, "0")
                     Debug.Print("Send ACK " & Str(testblock - 1) & " - " & hexb)
                     Debug.Print("Using Port: " & Str(SrcP))
                 End If
@@ -664,7 +664,7 @@ transfer_end:
                     '*********** Number to Byte ************
                     'https://www.codeproject.com/Tips/304039/Convert-Integer-to-Byte
 
-                    hexb = Hex(testblock).ToString.PadLeft(4, "0")
+                    hexb = Hex(testblock).PadLeft(4, "0")
                     dataReceived(0) = &H0
                     dataReceived(1) = &H3
                     dataReceived(2) = Int("&h" & Mid(hexb, 1, 2))
@@ -680,7 +680,7 @@ resend_block:
                         My.Application.DoEvents()
                         Dim ET As TimeSpan = Now.Subtract(start_time)
                         ' Each wait restarts at the latest send, as in the bootfile transfer.
-                        If CDbl(ET.TotalSeconds.ToString) > 65 Then
+                        If ET.TotalSeconds > 65 Then
                             B_Timeout = True
                         End If
                         If (b_send = False) Or (B_Timeout = True) Then
@@ -722,7 +722,7 @@ continue_loop:
                 ' The same end rule as above applies: an empty block blocknr + 1 follows a full
                 ' last block.
                 If dataReceived.Length = L_Transfer + 4 Then
-                    hexb = Hex(testblock).ToString.PadLeft(4, "0")
+                    hexb = Hex(testblock).PadLeft(4, "0")
                     blockarray(0) = &H0
                     blockarray(1) = &H3
                     blockarray(2) = Int("&h" & Mid(hexb, 1, 2))
@@ -732,7 +732,7 @@ continue_loop:
                     Debug.Print("Send ACK " & Str(testblock) & " - " & hexb)
                     Debug.Print("Using Port: " & Str(SrcP))
                 Else
-                    hexb = Hex(testblock - 1).ToString.PadLeft(4, "0")
+                    hexb = Hex(testblock - 1).PadLeft(4, "0")
                     Debug.Print("Send ACK " & Str(testblock - 1) & " - " & hexb)
                     Debug.Print("Using Port: " & Str(SrcP))
                 End If

@@ -171,7 +171,7 @@ Partial Public Class Frmmain
 
                     ' The block number is split into a high and a low byte. For example, 300 gives
                     ' "012C", which becomes 0x01, 0x2C.
-                    strhex = Hex$(I).ToString.PadLeft(4, "0")
+                    strhex = Hex$(I).PadLeft(4, "0")
                     ' Opcode 3 marks a data packet.
                     DATA(0) = 0
                     DATA(1) = 3
@@ -189,9 +189,7 @@ LabelWaiting1:      ' send data
                         Dim ti1 As DateTime = Now
                         TimeDifference = ti1.Subtract(Start_block)
                         Totaal = TimeDifference.TotalSeconds
-                        ' The string is converted back to a number for this comparison, so this is
-                        ' a 10-second limit.
-                        If Totaal.ToString > 10 Then B_Timeout = 1
+                        If Totaal > 10 Then B_Timeout = 1
                         ' Clearing b_send elsewhere stops the upload at the next poll.
                         If Not b_send Or B_Timeout Then GoTo LabelExit
 
@@ -225,7 +223,7 @@ LabelEndHere:
                     Oacknr = 0
                 Next
                 If DATA.Length = Blksize + 4 Then
-                    strhex = Hex$(I).ToString.PadLeft(4, "0")
+                    strhex = Hex$(I).PadLeft(4, "0")
                     ACK(0) = 0
                     ACK(1) = 3
                     ACK(2) = Int("&h" & Mid(strhex, 1, 2))
@@ -235,7 +233,7 @@ LabelEndHere:
                     Debug.Print("Using Port: " & Str(SrcP))
                 Else
 
-                    strhex = Hex$(I - 1).ToString.PadLeft(4, "0")
+                    strhex = Hex$(I - 1).PadLeft(4, "0")
                     ACK(0) = 0
                     ACK(1) = 3
                     ACK(2) = Int("&h" & Mid(strhex, 1, 2))
@@ -370,7 +368,7 @@ LabelExit:
                         Buffer.BlockCopy(DATA1, (I - 1) * Blksize, DATA, 4, Blksize)
                     End If
 
-                    strhex = Hex$(I).ToString.PadLeft(4, "0")
+                    strhex = Hex$(I).PadLeft(4, "0")
                     DATA(0) = 0
                     DATA(1) = 3
                     DATA(2) = Int("&h" & Mid(strhex, 1, 2))
@@ -385,7 +383,7 @@ LabelWaiting1:      ' send data
                         TimeDifference = ti1.Subtract(Start_block)
                         Totaal = TimeDifference.TotalSeconds
                         ' This upload allows 65 seconds per block instead of 10.
-                        If Totaal.ToString > 65 Then B_Timeout = 1
+                        If Totaal > 65 Then B_Timeout = 1
                         If Not b_send Or B_Timeout Then GoTo LabelExit
 
                         If Oacknr = fs2 Then
@@ -412,7 +410,7 @@ LabelEndHere:
                 Next
 
                 If DATA.Length = Blksize + 4 Then
-                    strhex = Hex$(I).ToString.PadLeft(4, "0")
+                    strhex = Hex$(I).PadLeft(4, "0")
                     ACK(0) = 0
                     ACK(1) = 3
                     ACK(2) = Int("&h" & Mid(strhex, 1, 2))
@@ -422,7 +420,7 @@ LabelEndHere:
                     Debug.Print("Using Port: " & Str(SrcP))
                 Else
                     ' This branch only prepares the debug text. No packet is sent.
-                    strhex = Hex$(I - 1).ToString.PadLeft(4, "0")
+                    strhex = Hex$(I - 1).PadLeft(4, "0")
                     Debug.Print("Send ACK " & Str(I - 1) & " - " & strhex)
                     Debug.Print("Using Port: " & Str(SrcP))
                 End If

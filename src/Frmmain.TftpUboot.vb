@@ -106,7 +106,7 @@ Partial Public Class Frmmain
                 ' the next line adds one when it rounded down: 1100 / 512 = 2.15 gives 2 + 1 = 3,
                 ' while 1300 / 512 = 2.54 already gives 3.
                 nr = CLng(filesize / blksize)
-                If nr < (CDbl(CLng(filesize) / blksize)) Then nr = nr + 1
+                If nr < filesize / blksize Then nr = nr + 1
 
                 percent1 = 0
 
@@ -138,7 +138,7 @@ Partial Public Class Frmmain
 
                     ' The block number goes out high byte first. For example, 300 becomes "012C",
                     ' giving bytes &H01 and &H2C.
-                    reply = Hex(i).ToString.PadLeft(4, "0")
+                    reply = Hex(i).PadLeft(4, "0")
                     bytesToSend(0) = 0
                     bytesToSend(1) = 3
                     bytesToSend(2) = CByte(Int(("&h" & Mid(reply, 1, 2))))
@@ -165,7 +165,7 @@ Sendagain:
                         te = etp.TotalSeconds
                         ' The timeout is 10 seconds from the last send of this block. Each jump to
                         ' Sendagain restarts the clock.
-                        If te.ToString > 10 Then B_Timeout = True
+                        If te > 10 Then B_Timeout = True
 
 
                         ' A cleared b_send or a timeout abandons the whole transfer, including the
@@ -206,7 +206,7 @@ nextnr:
                 ' 512, an empty DATA packet numbered 3 marks the end. bytesToSend2 is still 4
                 ' bytes here.
                 If (bytesToSend.Length) = blksize + 4 Then
-                    reply = Hex(i).ToString.PadLeft(4, "0")
+                    reply = Hex(i).PadLeft(4, "0")
 
                     bytesToSend2(0) = 0
                     bytesToSend2(1) = 3
@@ -220,7 +220,7 @@ nextnr:
 
                 Else
                     ' A short last block already ended the transfer, so nothing more is sent.
-                    reply = Hex(i - 1).ToString.PadLeft(4, "0")
+                    reply = Hex(i - 1).PadLeft(4, "0")
                     Debug.Print("Send ACK " & Str(i - 1) & " - " & reply)
                     Debug.Print("Using Port: " & Str(SrcP))
                 End If
@@ -329,7 +329,7 @@ refreshnr:
 
                 ' Block count rounded up, as in Bevestig_mini.
                 nr = CLng(filesize / blksize)
-                If nr < (CDbl(CLng(filesize) / blksize)) Then nr = nr + 1
+                If nr < filesize / blksize Then nr = nr + 1
 
                 percent2 = 0
 
@@ -355,7 +355,7 @@ refreshnr:
                         Buffer.BlockCopy(memory, (i - 1) * blksize, bytesToSend, 4, blksize)
                     End If
 
-                    reply = Hex(i).ToString.PadLeft(4, "0")
+                    reply = Hex(i).PadLeft(4, "0")
                     bytesToSend(0) = 0
                     bytesToSend(1) = 3
                     bytesToSend(2) = CByte(Int(("&h" & Mid(reply, 1, 2))))
@@ -376,7 +376,7 @@ Sendagain:
                         etp = tn.Subtract(ts)
                         Dim te As Double
                         te = etp.TotalSeconds
-                        If te.ToString > 10 Then B_Timeout = True
+                        If te > 10 Then B_Timeout = True
 
 
                         If b_send = False Or B_Timeout = True Then GoTo refreshnr
@@ -412,7 +412,7 @@ nextnr:
                 Next i
                 ' An exact multiple of blksize is ended with an empty DATA packet numbered nr + 1.
                 If (bytesToSend.Length) = blksize + 4 Then
-                    reply = Hex(i).ToString.PadLeft(4, "0")
+                    reply = Hex(i).PadLeft(4, "0")
 
                     bytesToSend2(0) = 0
                     bytesToSend2(1) = 3
@@ -428,7 +428,7 @@ nextnr:
                     Me.Debug_log("Using Port: " & Str(SrcP))
 
                 Else
-                    reply = Hex(i - 1).ToString.PadLeft(4, "0")
+                    reply = Hex(i - 1).PadLeft(4, "0")
                     Debug.Print("Send ACK " & Str(i - 1) & " - " & reply)
                     Me.Debug_log("Send ACK " & Str(i - 1) & " - " & reply)
                     Debug.Print("Using Port: " & Str(SrcP))
