@@ -52,7 +52,6 @@ Partial Public Class Frmmain
         bootip = IP_adres(Trim(TxtIp.Text))
         bootsvrip = IP_adres(Trim(TxtServerip.Text))
         bootgatw = IP_adres(Trim(TxtGateway.Text))
-        bootgatw = IP_adres(Trim(TxtGateway.Text))
         bootmac = IP_adres(Trim(TxtMac.Text))
         bootsub = IP_adres(Trim(TxtSubmask.Text))
 

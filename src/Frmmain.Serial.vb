@@ -202,7 +202,6 @@ Partial Public Class Frmmain
             TxtSerial.Invoke(d, New Object() {strData1})
         Else
             If strData1 <> Nothing Or strData1 <> "" Then
-                Dim m As [String] = ""
                 TxtSerial.AppendText(strData1)
                 TxtSerial.SelectionStart = TxtSerial.TextLength
                 TxtSerial.Focus()
@@ -377,15 +376,11 @@ Partial Public Class Frmmain
 
     Function Prompt() As Boolean
         Prompt = False
+        ' Empty text, or a prompt with too little after it, is no prompt yet.
         If TxtSerial.Text = "" Then
-            Prompt = Prompt
-
         ElseIf Len(TxtSerial.Text) < 14 And TxtSerial.Text.Contains("STB7100-REF>") Then
-            Prompt = Prompt
         ElseIf Len(TxtSerial.Text) < 8 And TxtSerial.Text.Contains("HDBOX>") Then
-            Prompt = Prompt
         ElseIf Len(TxtSerial.Text) < 10 And TxtSerial.Text.Contains("STi710x>") Then
-            Prompt = Prompt
         Else
             If Len(TxtSerial.Text) > 13 Then
                 ' Each window starts one character further back than the prompt's length and stops

@@ -233,17 +233,14 @@ Partial Public Class Frmmain
     End Function
 
     Public Sub receive()
-        Dim Rcvbuffer(28) As Byte
-        Dim dummy As Object
         While b_Connected
             ' Polls the socket and sleeps 1 ms when nothing is waiting, so the loop ends within
             ' one poll of b_Connected turning False.
             If listenerTrace.Available Then
-                Dim msg As String = ""
                 If listenerTrace.Available Then
                     Dim length As Integer = listenerTrace.Available
                     Dim mes(length) As Byte
-                    dummy = listenerTrace.Receive(mes, length, 0)
+                    listenerTrace.Receive(mes, length, 0)
                     ' Bytes 20 to 23 are read as the UDP source and destination ports, which
                     ' assumes each datagram arrives with a 20-byte IPv4 header in front of the UDP
                     ' header. Once b_send is set the ports are no longer updated.
@@ -358,17 +355,14 @@ Partial Public Class Frmmain
 
     End Sub
     Public Sub receive1()
-        Dim Rcvbuffer(28) As Byte
-        Dim dummy As Object
 
         While b_Connected And b_send
             If listenerTrace1.Available Then
-                Dim msg As String = ""
                 If listenerTrace1.Available Then
                     Try
                         Dim length As Integer = listenerTrace1.Available
                         Dim mes(length) As Byte
-                        dummy = listenerTrace1.Receive(mes, length, 0)
+                        listenerTrace1.Receive(mes, length, 0)
                         If mes.Length > 3 Then
                             If DstP = 69 Then
                                 ' On this socket the TFTP opcode is at bytes 0 and 1, with no IP

@@ -22,7 +22,6 @@ Partial Public Class Frmmain
             Dim testblock As Integer = 1
             Dim blocknr As Long = 1
             Dim L_Transfer As Integer = 512 '1 - 65464
-            Dim sblockcnt As Integer = 10
             Dim totalbytesrec As Integer = 0
             Dim hexb As String
             Dim remotetInp As String = Trim(TxtIp.Text)
@@ -300,7 +299,6 @@ transfer_end:
             Dim testblock As Integer = 1
             Dim blocknr As Long = 1
             Dim L_Transfer As Integer = 512 '1 - 65464
-            Dim sblockcnt As Integer = 10
             Dim totalbytesrec As Integer = 0
             Dim hexb As String
             Dim remotetInp As String = Trim(TxtIp.Text)
@@ -531,7 +529,6 @@ transfer_end:
             Dim testblock As Integer = 1
             Dim blocknr As Long = 1
             Dim L_Transfer As Integer = 512 '1 - 65464
-            Dim sblockcnt As Integer = 10
             Dim totalbytesrec As Integer = 0
             Dim hexb As String
             Dim remotetInp As String = Trim(TxtIp.Text)

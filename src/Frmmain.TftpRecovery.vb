@@ -38,8 +38,8 @@ Partial Public Class Frmmain
         Else
             '--- Variable deklaraties ---'
             Dim strhex, strip As String
-            Dim I, Blksize, Waiting_time As Integer
-            Dim ACK(3), DATA(), DATA1(), ACK1(), lbytes() As Byte
+            Dim I, Blksize As Integer
+            Dim ACK(3), DATA(), ACK1(), lbytes() As Byte
             Dim remote As IPEndPoint
             Dim strhex1 As String
             Dim reta1 As Integer
@@ -60,7 +60,6 @@ Partial Public Class Frmmain
             reta1 = 0
             '--- indexing variables / variabelen toewijzen ---'
             I = 1 'loop variable
-            Waiting_time = 10 '10 seconden wachttijd'
             '--- ipadress omzetten naar endpoint-format'
             strip = Trim(TxtIp.Text)
             remote = New IPEndPoint(IPAddress.Parse(strip), SrcP)
@@ -70,7 +69,6 @@ Partial Public Class Frmmain
                 Blksize = L_Blksize
             End If
             ReDim DATA(Blksize - 1 + 4) 'ZIJNDE DE HEADER 4 BYTES+BLKSIZE'
-            ReDim DATA1(Blksize - 1) 'EMPTY DATA-ARRAY
             ReDim lbytes(3)
             System.Threading.Thread.Sleep(200)
 
@@ -260,7 +258,7 @@ LabelExit:
         Else
             '--- Variable deklaraties ---'
             Dim strhex, strip As String
-            Dim I, Blksize, Waiting_time As Integer
+            Dim I, Blksize As Integer
             Dim ACK(3), DATA(), DATA1(), ACK1(), lbytes() As Byte
             Dim remote As IPEndPoint
             Dim strhex1 As String
@@ -279,7 +277,6 @@ LabelExit:
             reta1 = 0
             '--- indexing variables / variabelen toewijzen ---'
             I = 1 'loop variable
-            Waiting_time = 10 '10 seconden wachttijd'
             '--- ipadress omzetten naar endpoint-format'
             strip = Trim(TxtIp.Text)
             remote = New IPEndPoint(IPAddress.Parse(strip), SrcP)

@@ -27,14 +27,12 @@ Partial Public Class Frmmain
             Dim i As Integer
             Dim nr As Long
             Dim blksize As Int32
-            Dim lengte As Integer
             Dim retries As Integer
             Dim strIp As String
             Dim reply As String
             i = 1
             nr = 1
             blksize = 512
-            lengte = 10
             retries = 0
 
             strIp = Trim(Me.TxtIp.Text)
@@ -256,7 +254,6 @@ refreshnr:
             Dim i As Integer
             Dim nr As Long
             Dim blksize As Int32
-            Dim lengte As Integer
             Dim retries As Integer
             Dim strIp As String
             Dim reply As String
@@ -264,7 +261,6 @@ refreshnr:
             i = 1
             nr = 1
             blksize = 512
-            lengte = 10
             retries = 0
 
 
