@@ -22,7 +22,7 @@ Partial Public Class Frmmain
             Dim testblock As Integer = 1
             Dim blocknr As Long = 1
             Dim L_Transfer As Integer = 512 '1 - 65464
-            Dim totalbytesrec As Integer = 0
+            Dim retries As Integer = 0
             Dim hexb As String
             Dim remotetInp As String = Trim(TxtIp.Text)
             ' SrcP is the remote port for every packet. IPAddress.Parse throws if TxtIp does not
@@ -38,9 +38,9 @@ Partial Public Class Frmmain
 
             ' Four header bytes (opcode and block number) come before the payload, so 512-byte
             ' blocks give 516-byte packets.
-            Dim dataReceived(L_Transfer - 1 + 4) As Byte
+            Dim block_packet(L_Transfer - 1 + 4) As Byte
             Dim data_tosend(L_Transfer - 1) As Byte
-            Dim ACK(3) As Byte
+            Dim single_packet(3) As Byte
 
             Dim fsQ As New FileStream(fileUrecover, FileMode.Open, FileAccess.Read)
             Dim filereader As New BinaryReader(fsQ)
@@ -124,23 +124,22 @@ Partial Public Class Frmmain
                 Dim fsO As New FileStream(fileUrecover, FileMode.Open, FileAccess.Read)
 
                 Dim filereaderG As New BinaryReader(fsO)
-                dataReceived = filereaderG.ReadBytes(fsO.Length)
+                block_packet = filereaderG.ReadBytes(fsO.Length)
                 filereaderG.Close()
                 fsO.Dispose()
 
-                ' Despite its name, ACK here holds that DATA packet: opcode 3, block 1, then the
-                ' whole file.
-                ACK = New Byte(dataReceived.Length + 3) {}
-                ACK(0) = 0
-                ACK(1) = 3
-                ACK(2) = 0
-                ACK(3) = testblock
+                ' single_packet holds that DATA packet: opcode 3, block 1, then the whole file.
+                single_packet = New Byte(block_packet.Length + 3) {}
+                single_packet(0) = 0
+                single_packet(1) = 3
+                single_packet(2) = 0
+                single_packet(3) = testblock
 
-                For i As Integer = 0 To dataReceived.Length - 1
-                    ACK(i + 4) = dataReceived(i)
+                For i As Integer = 0 To block_packet.Length - 1
+                    single_packet(i + 4) = block_packet(i)
                 Next
 
-                listenerTrace1.SendTo(ACK, 0, ACK.Length, SocketFlags.None, ipeTinput)
+                listenerTrace1.SendTo(single_packet, 0, single_packet.Length, SocketFlags.None, ipeTinput)
             Else
 
                 ' This rounds the block count up. Assigning the Double quotient to a Long rounds
@@ -169,13 +168,13 @@ Partial Public Class Frmmain
                     If testblock = (blocknr) Then
                         Dim lastbytes As Integer
                         lastbytes = data_tosend.Length - ((testblock - 1) * L_Transfer)
-                        dataReceived = New Byte(lastbytes + 3) {}
-                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, dataReceived, 4, lastbytes)
+                        block_packet = New Byte(lastbytes + 3) {}
+                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, block_packet, 4, lastbytes)
                         Debug.Print("Lastbytes: " & Str(lastbytes))
                     Else
                         ' Full blocks reuse one buffer; the payload is overwritten here and the
                         ' header below.
-                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, dataReceived, 4, L_Transfer)
+                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, block_packet, 4, L_Transfer)
                     End If
 
                     '*********** Number to Byte ************
@@ -184,14 +183,14 @@ Partial Public Class Frmmain
                     hexb = Hex(testblock).PadLeft(4, "0")
                     ' The block number goes as two bytes, high byte first, taken from its
                     ' four-digit hex form: block 300 becomes "012C", sent as 0x01, 0x2C.
-                    dataReceived(0) = &H0
-                    dataReceived(1) = &H3
-                    dataReceived(2) = Int("&h" & Mid(hexb, 1, 2))
-                    dataReceived(3) = Int("&h" & Mid(hexb, 3, 2))
+                    block_packet(0) = &H0
+                    block_packet(1) = &H3
+                    block_packet(2) = Int("&h" & Mid(hexb, 1, 2))
+                    block_packet(3) = Int("&h" & Mid(hexb, 3, 2))
 
                     '*********** einde Number to Byte *******************
 resend_block:
-                    listenerTrace1.SendTo(dataReceived, 0, dataReceived.Length, SocketFlags.None, ipeTinput)
+                    listenerTrace1.SendTo(block_packet, 0, block_packet.Length, SocketFlags.None, ipeTinput)
                     ' This line runs again on every resend, so the time-out counts from the latest
                     ' send, not the first.
                     Dim start_time = Now
@@ -229,9 +228,9 @@ resend_block:
                             End If
 
                             ' Counts resends of the current block; more than 5 ends the transfer.
-                            totalbytesrec += 1
+                            retries += 1
 
-                            If totalbytesrec > 5 Then
+                            If retries > 5 Then
                                 GoTo transfer_end
                             End If
 
@@ -246,7 +245,7 @@ continue_loop:
                     ' Oacknr is cleared so the ACK for this block cannot end the wait for the next
                     ' one.
                     block_before = testblock
-                    totalbytesrec = 0
+                    retries = 0
                     Oacknr = 0
 
 
@@ -256,7 +255,7 @@ continue_loop:
                 ' packet with only its header and that number is sent, so the device sees a short
                 ' packet and ends the transfer. For example, 2048 bytes at 512 sends blocks 1 to 4
                 ' full, then an empty block 5. Otherwise nothing more is sent.
-                If dataReceived.Length = L_Transfer + 4 Then
+                If block_packet.Length = L_Transfer + 4 Then
                     hexb = Hex(testblock).PadLeft(4, "0")
                     blockarray(0) = &H0
                     blockarray(1) = &H3
@@ -299,7 +298,7 @@ transfer_end:
             Dim testblock As Integer = 1
             Dim blocknr As Long = 1
             Dim L_Transfer As Integer = 512 '1 - 65464
-            Dim totalbytesrec As Integer = 0
+            Dim retries As Integer = 0
             Dim hexb As String
             Dim remotetInp As String = Trim(TxtIp.Text)
             Dim ipeTinput As New IPEndPoint(IPAddress.Parse(remotetInp), SrcP)
@@ -310,9 +309,9 @@ transfer_end:
                 L_Transfer = L_Blksize
             End If
 
-            Dim dataReceived(L_Transfer - 1 + 4) As Byte
+            Dim block_packet(L_Transfer - 1 + 4) As Byte
             Dim data_tosend(L_Transfer - 1) As Byte
-            Dim ACK(3) As Byte
+            Dim single_packet(3) As Byte
 
             Dim fsQ As New FileStream(TxtFullO.Text, FileMode.Open, FileAccess.Read)
             Dim filereader As New BinaryReader(fsQ)
@@ -386,21 +385,21 @@ transfer_end:
 
                 Dim fsO As New FileStream(TxtFullO.Text, FileMode.Open, FileAccess.Read)
                 Dim filereaderG As New BinaryReader(fsO)
-                dataReceived = filereaderG.ReadBytes(fsO.Length)
+                block_packet = filereaderG.ReadBytes(fsO.Length)
                 filereaderG.Close()
                 fsO.Dispose()
 
-                ACK = New Byte(dataReceived.Length + 3) {}
-                ACK(0) = 0
-                ACK(1) = 3
-                ACK(2) = 0
-                ACK(3) = testblock
+                single_packet = New Byte(block_packet.Length + 3) {}
+                single_packet(0) = 0
+                single_packet(1) = 3
+                single_packet(2) = 0
+                single_packet(3) = testblock
 
-                For i As Integer = 0 To dataReceived.Length - 1
-                    ACK(i + 4) = dataReceived(i)
+                For i As Integer = 0 To block_packet.Length - 1
+                    single_packet(i + 4) = block_packet(i)
                 Next
 
-                listenerTrace1.SendTo(ACK, 0, ACK.Length, SocketFlags.None, ipeTinput)
+                listenerTrace1.SendTo(single_packet, 0, single_packet.Length, SocketFlags.None, ipeTinput)
             Else
 
                 blocknr = filesize / L_Transfer
@@ -421,25 +420,25 @@ transfer_end:
                     If testblock = (blocknr) Then
                         Dim lastbytes As Integer
                         lastbytes = data_tosend.Length - ((testblock - 1) * L_Transfer)
-                        dataReceived = New Byte(lastbytes + 3) {}
-                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, dataReceived, 4, lastbytes)
+                        block_packet = New Byte(lastbytes + 3) {}
+                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, block_packet, 4, lastbytes)
                         Debug.Print("Lastbytes: " & Str(lastbytes))
                     Else
-                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, dataReceived, 4, L_Transfer)
+                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, block_packet, 4, L_Transfer)
                     End If
 
                     '*********** Number to Byte ************
                     'https://www.codeproject.com/Tips/304039/Convert-Integer-to-Byte
 
                     hexb = Hex(testblock).PadLeft(4, "0")
-                    dataReceived(0) = &H0
-                    dataReceived(1) = &H3
-                    dataReceived(2) = Int("&h" & Mid(hexb, 1, 2))
-                    dataReceived(3) = Int("&h" & Mid(hexb, 3, 2))
+                    block_packet(0) = &H0
+                    block_packet(1) = &H3
+                    block_packet(2) = Int("&h" & Mid(hexb, 1, 2))
+                    block_packet(3) = Int("&h" & Mid(hexb, 3, 2))
 
                     '*********** einde Number to Byte *******************
 resend_block:
-                    listenerTrace1.SendTo(dataReceived, 0, dataReceived.Length, SocketFlags.None, ipeTinput)
+                    listenerTrace1.SendTo(block_packet, 0, block_packet.Length, SocketFlags.None, ipeTinput)
                     Dim start_time = Now
 
                     B_Timeout = False
@@ -465,9 +464,9 @@ resend_block:
 
                             End If
 
-                            totalbytesrec += 1
+                            retries += 1
 
-                            If totalbytesrec > 5 Then
+                            If retries > 5 Then
                                 GoTo transfer_end
                             End If
 
@@ -480,7 +479,7 @@ resend_block:
                     End While
 continue_loop:
                     block_before = testblock
-                    totalbytesrec = 0
+                    retries = 0
                     Oacknr = 0
 
 
@@ -488,7 +487,7 @@ continue_loop:
 
                 ' The same end rule as above applies: an empty block blocknr + 1 follows a full
                 ' last block.
-                If dataReceived.Length = L_Transfer + 4 Then
+                If block_packet.Length = L_Transfer + 4 Then
                     hexb = Hex(testblock).PadLeft(4, "0")
                     blockarray(0) = &H0
                     blockarray(1) = &H3
@@ -529,7 +528,7 @@ transfer_end:
             Dim testblock As Integer = 1
             Dim blocknr As Long = 1
             Dim L_Transfer As Integer = 512 '1 - 65464
-            Dim totalbytesrec As Integer = 0
+            Dim retries As Integer = 0
             Dim hexb As String
             Dim remotetInp As String = Trim(TxtIp.Text)
             Dim ipeTinput As New IPEndPoint(IPAddress.Parse(remotetInp), SrcP)
@@ -540,9 +539,9 @@ transfer_end:
                 L_Transfer = L_Blksize
             End If
 
-            Dim dataReceived(L_Transfer - 1 + 4) As Byte
+            Dim block_packet(L_Transfer - 1 + 4) As Byte
             Dim data_tosend(L_Transfer - 1) As Byte
-            Dim ACK(3) As Byte
+            Dim single_packet(3) As Byte
 
             Dim fsQ As New FileStream(TxtFullO1.Text, FileMode.Open, FileAccess.Read)
             Dim filereader As New BinaryReader(fsQ)
@@ -616,21 +615,21 @@ transfer_end:
 
                 Dim fsO As New FileStream(TxtFullO1.Text, FileMode.Open, FileAccess.Read)
                 Dim filereaderG As New BinaryReader(fsO)
-                dataReceived = filereaderG.ReadBytes(fsO.Length)
+                block_packet = filereaderG.ReadBytes(fsO.Length)
                 filereaderG.Close()
                 fsO.Dispose()
 
-                ACK = New Byte(dataReceived.Length + 3) {}
-                ACK(0) = 0
-                ACK(1) = 3
-                ACK(2) = 0
-                ACK(3) = testblock
+                single_packet = New Byte(block_packet.Length + 3) {}
+                single_packet(0) = 0
+                single_packet(1) = 3
+                single_packet(2) = 0
+                single_packet(3) = testblock
 
-                For i As Integer = 0 To dataReceived.Length - 1
-                    ACK(i + 4) = dataReceived(i)
+                For i As Integer = 0 To block_packet.Length - 1
+                    single_packet(i + 4) = block_packet(i)
                 Next
 
-                listenerTrace1.SendTo(ACK, 0, ACK.Length, SocketFlags.None, ipeTinput)
+                listenerTrace1.SendTo(single_packet, 0, single_packet.Length, SocketFlags.None, ipeTinput)
             Else
 
                 blocknr = filesize / L_Transfer
@@ -651,25 +650,25 @@ transfer_end:
                     If testblock = (blocknr) Then
                         Dim lastbytes As Integer
                         lastbytes = data_tosend.Length - ((testblock - 1) * L_Transfer)
-                        dataReceived = New Byte(lastbytes + 3) {}
-                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, dataReceived, 4, lastbytes)
+                        block_packet = New Byte(lastbytes + 3) {}
+                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, block_packet, 4, lastbytes)
                         Debug.Print("Lastbytes: " & Str(lastbytes))
                     Else
-                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, dataReceived, 4, L_Transfer)
+                        Buffer.BlockCopy(data_tosend, (testblock - 1) * L_Transfer, block_packet, 4, L_Transfer)
                     End If
 
                     '*********** Number to Byte ************
                     'https://www.codeproject.com/Tips/304039/Convert-Integer-to-Byte
 
                     hexb = Hex(testblock).PadLeft(4, "0")
-                    dataReceived(0) = &H0
-                    dataReceived(1) = &H3
-                    dataReceived(2) = Int("&h" & Mid(hexb, 1, 2))
-                    dataReceived(3) = Int("&h" & Mid(hexb, 3, 2))
+                    block_packet(0) = &H0
+                    block_packet(1) = &H3
+                    block_packet(2) = Int("&h" & Mid(hexb, 1, 2))
+                    block_packet(3) = Int("&h" & Mid(hexb, 3, 2))
 
                     '*********** einde Number to Byte *******************
 resend_block:
-                    listenerTrace1.SendTo(dataReceived, 0, dataReceived.Length, SocketFlags.None, ipeTinput)
+                    listenerTrace1.SendTo(block_packet, 0, block_packet.Length, SocketFlags.None, ipeTinput)
                     Dim start_time = Now
 
                     B_Timeout = False
@@ -695,9 +694,9 @@ resend_block:
 
                             End If
 
-                            totalbytesrec += 1
+                            retries += 1
 
-                            If totalbytesrec > 5 Then
+                            If retries > 5 Then
                                 GoTo transfer_end
                             End If
 
@@ -710,7 +709,7 @@ resend_block:
                     End While
 continue_loop:
                     block_before = testblock
-                    totalbytesrec = 0
+                    retries = 0
                     Oacknr = 0
 
 
@@ -718,7 +717,7 @@ continue_loop:
 
                 ' The same end rule as above applies: an empty block blocknr + 1 follows a full
                 ' last block.
-                If dataReceived.Length = L_Transfer + 4 Then
+                If block_packet.Length = L_Transfer + 4 Then
                     hexb = Hex(testblock).PadLeft(4, "0")
                     blockarray(0) = &H0
                     blockarray(1) = &H3

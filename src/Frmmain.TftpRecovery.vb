@@ -39,17 +39,17 @@ Partial Public Class Frmmain
             '--- Variable deklaraties ---'
             Dim strhex, strip As String
             Dim I, Blksize As Integer
-            Dim ACK(3), DATA(), ACK1(), lbytes() As Byte
+            Dim end_block(3), DATA(), ACK1(), lbytes() As Byte
             Dim remote As IPEndPoint
             Dim strhex1 As String
-            Dim reta1 As Integer
+            Dim retries As Integer
             Dim fR3 As System.IO.BinaryReader
             Dim fS3 As System.IO.FileStream
             Dim Start_block As DateTime
             Dim no_upload_sectors As Long
             Dim x As Integer
             Dim ff3 As System.IO.FileStream
-            Dim fs2 As Long
+            Dim block_before As Long
             Dim bool_acknr() As Boolean
             Dim TimeDifference As TimeSpan
             Dim Totaal As Double
@@ -57,7 +57,7 @@ Partial Public Class Frmmain
             Const filepart As Integer = 65536 '64K
             '--- Variable definitie ---'
             Blksize = 512
-            reta1 = 0
+            retries = 0
             '--- indexing variables / variabelen toewijzen ---'
             I = 1 'loop variable
             '--- ipadress omzetten naar endpoint-format'
@@ -144,7 +144,7 @@ Partial Public Class Frmmain
                 Next
                 ReDim bool_acknr(no_upload_sectors)
                 ' No block comes before the first, so no acknowledgement counts as a repeat yet.
-                fs2 = -1
+                block_before = -1
                 ' The checksum covers the whole buffer as sent, including the boot-argument area
                 ' and the padding.
                 CRC32 = GetCRC32_bootarg(chksum_array)
@@ -196,7 +196,7 @@ LabelWaiting1:      ' send data
                         ' the wait goes on for this block's acknowledgement. The first such repeat
                         ' per block number is recorded in bool_acknr. A later repeat of the same
                         ' number moves on to the next block without waiting.
-                        If Oacknr = fs2 Then
+                        If Oacknr = block_before Then
                             If Oacknr < no_upload_sectors Then
                                 If bool_acknr(Oacknr) = 0 Then
                                     bool_acknr(Oacknr) = 1
@@ -205,37 +205,37 @@ LabelWaiting1:      ' send data
                                     GoTo LabelEndHere
                                 End If
                             End If
-                            reta1 = reta1 + 1
+                            retries = retries + 1
                             ' More than five resends of one block end the transfer.
-                            If reta1 > 5 Then GoTo LabelExit
+                            If retries > 5 Then GoTo LabelExit
                             Debug.Print("Send Block Again " & Str(I) & " size: " & Str(I * Blksize) & "/" & Str(filesize) & " - Sourceport: " & Str(SrcP))
                             Oacknr = 0
                             GoTo LabelWaiting1
                         End If
                     Loop
 LabelEndHere:
-                    ' fs2 holds the last block that finished, for the repeat check above.
-                    fs2 = I
-                    reta1 = 0
+                    ' block_before holds the last block that finished, for the repeat check above.
+                    block_before = I
+                    retries = 0
                     ' Oacknr is reset so an old acknowledgement cannot end the next block's wait.
                     Oacknr = 0
                 Next
                 If DATA.Length = Blksize + 4 Then
                     strhex = Hex$(I).PadLeft(4, "0")
-                    ACK(0) = 0
-                    ACK(1) = 3
-                    ACK(2) = Int("&h" & Mid(strhex, 1, 2))
-                    ACK(3) = Int("&h" & Mid(strhex, 3, 2))
-                    listenerTrace1.SendTo(ACK, 0, ACK.Length, SocketFlags.None, remote)
+                    end_block(0) = 0
+                    end_block(1) = 3
+                    end_block(2) = Int("&h" & Mid(strhex, 1, 2))
+                    end_block(3) = Int("&h" & Mid(strhex, 3, 2))
+                    listenerTrace1.SendTo(end_block, 0, end_block.Length, SocketFlags.None, remote)
                     Debug.Print("Send ACK " & Str(I) & " - " & strhex)
                     Debug.Print("Using Port: " & Str(SrcP))
                 Else
 
                     strhex = Hex$(I - 1).PadLeft(4, "0")
-                    ACK(0) = 0
-                    ACK(1) = 3
-                    ACK(2) = Int("&h" & Mid(strhex, 1, 2))
-                    ACK(3) = Int("&h" & Mid(strhex, 3, 2))
+                    end_block(0) = 0
+                    end_block(1) = 3
+                    end_block(2) = Int("&h" & Mid(strhex, 1, 2))
+                    end_block(3) = Int("&h" & Mid(strhex, 3, 2))
                     Debug.Print("Send ACK " & Str(I - 1) & " - " & strhex)
                     Debug.Print("Using Port: " & Str(SrcP))
                 End If
@@ -259,22 +259,22 @@ LabelExit:
             '--- Variable deklaraties ---'
             Dim strhex, strip As String
             Dim I, Blksize As Integer
-            Dim ACK(3), DATA(), DATA1(), ACK1(), lbytes() As Byte
+            Dim end_block(3), DATA(), DATA1(), ACK1(), lbytes() As Byte
             Dim remote As IPEndPoint
             Dim strhex1 As String
-            Dim reta1 As Integer
+            Dim retries As Integer
             Dim fR3 As System.IO.BinaryReader
             Dim fS3 As System.IO.FileStream
             Dim Start_block As DateTime
             Dim no_upload_sectors As Long
             Dim x As Integer
-            Dim fs2 As Long
+            Dim block_before As Long
             Dim bool_acknr() As Boolean
             Dim TimeDifference As TimeSpan
             Dim Totaal As Double
             '--- Variable definitie ---'
             Blksize = 512
-            reta1 = 0
+            retries = 0
             '--- indexing variables / variabelen toewijzen ---'
             I = 1 'loop variable
             '--- ipadress omzetten naar endpoint-format'
@@ -348,7 +348,7 @@ LabelExit:
                 percent4 = 0
                 ReDim bool_acknr(no_upload_sectors)
                 ' No block comes before the first, so no acknowledgement counts as a repeat yet.
-                fs2 = -1
+                block_before = -1
                 ' Here the checksum covers only the file bytes.
                 CRC32 = GetCRC32_bootarg(DATA1)
                 Debug.Print("Memory CRC32: " & CRC32)
@@ -383,7 +383,7 @@ LabelWaiting1:      ' send data
                         If Totaal > 65 Then B_Timeout = 1
                         If Not b_send Or B_Timeout Then GoTo LabelExit
 
-                        If Oacknr = fs2 Then
+                        If Oacknr = block_before Then
 
                             If Oacknr < no_upload_sectors Then
                                 If bool_acknr(Oacknr) = 0 Then
@@ -393,26 +393,26 @@ LabelWaiting1:      ' send data
                                     GoTo LabelEndHere
                                 End If
                             End If
-                            reta1 = reta1 + 1
-                            If reta1 > 5 Then GoTo LabelExit
+                            retries = retries + 1
+                            If retries > 5 Then GoTo LabelExit
                             Debug.Print("Send Block Again " & Str(I) & " size: " & Str(I * Blksize) & "/" & Str(filesize) & " - Sourceport: " & Str(SrcP))
                             Oacknr = 0
                             GoTo LabelWaiting1
                         End If
                     Loop
 LabelEndHere:
-                    fs2 = I
-                    reta1 = 0
+                    block_before = I
+                    retries = 0
                     Oacknr = 0
                 Next
 
                 If DATA.Length = Blksize + 4 Then
                     strhex = Hex$(I).PadLeft(4, "0")
-                    ACK(0) = 0
-                    ACK(1) = 3
-                    ACK(2) = Int("&h" & Mid(strhex, 1, 2))
-                    ACK(3) = Int("&h" & Mid(strhex, 3, 2))
-                    listenerTrace1.SendTo(ACK, 0, ACK.Length, SocketFlags.None, remote)
+                    end_block(0) = 0
+                    end_block(1) = 3
+                    end_block(2) = Int("&h" & Mid(strhex, 1, 2))
+                    end_block(3) = Int("&h" & Mid(strhex, 3, 2))
+                    listenerTrace1.SendTo(end_block, 0, end_block.Length, SocketFlags.None, remote)
                     Debug.Print("Send ACK " & Str(I) & " - " & strhex)
                     Debug.Print("Using Port: " & Str(SrcP))
                 Else

@@ -29,7 +29,7 @@ Partial Public Class Frmmain
             Dim blksize As Int32
             Dim retries As Integer
             Dim strIp As String
-            Dim reply As String
+            Dim strhex As String
             i = 1
             nr = 1
             blksize = 512
@@ -136,11 +136,11 @@ Partial Public Class Frmmain
 
                     ' The block number goes out high byte first. For example, 300 becomes "012C",
                     ' giving bytes &H01 and &H2C.
-                    reply = Hex(i).PadLeft(4, "0")
+                    strhex = Hex(i).PadLeft(4, "0")
                     bytesToSend(0) = 0
                     bytesToSend(1) = 3
-                    bytesToSend(2) = CByte(Int(("&h" & Mid(reply, 1, 2))))
-                    bytesToSend(3) = CByte(Int(("&h" & Mid(reply, 3, 2))))
+                    bytesToSend(2) = CByte(Int(("&h" & Mid(strhex, 1, 2))))
+                    bytesToSend(3) = CByte(Int(("&h" & Mid(strhex, 3, 2))))
 
 Sendagain:
 
@@ -204,22 +204,22 @@ nextnr:
                 ' 512, an empty DATA packet numbered 3 marks the end. bytesToSend2 is still 4
                 ' bytes here.
                 If (bytesToSend.Length) = blksize + 4 Then
-                    reply = Hex(i).PadLeft(4, "0")
+                    strhex = Hex(i).PadLeft(4, "0")
 
                     bytesToSend2(0) = 0
                     bytesToSend2(1) = 3
 
-                    bytesToSend2(2) = CByte(Int(("&h" & Mid(reply, 1, 2))))
-                    bytesToSend2(3) = CByte(Int(("&h" & Mid(reply, 3, 2))))
+                    bytesToSend2(2) = CByte(Int(("&h" & Mid(strhex, 1, 2))))
+                    bytesToSend2(3) = CByte(Int(("&h" & Mid(strhex, 3, 2))))
                     listenerTrace1.SendTo(bytesToSend2, 0, bytesToSend2.Length, SocketFlags.None, dstPoint1)
 
-                    Debug.Print("Send ACK " & Str(i) & " - " & reply)
+                    Debug.Print("Send ACK " & Str(i) & " - " & strhex)
                     Debug.Print("Using Port: " & Str(SrcP))
 
                 Else
                     ' A short last block already ended the transfer, so nothing more is sent.
-                    reply = Hex(i - 1).PadLeft(4, "0")
-                    Debug.Print("Send ACK " & Str(i - 1) & " - " & reply)
+                    strhex = Hex(i - 1).PadLeft(4, "0")
+                    Debug.Print("Send ACK " & Str(i - 1) & " - " & strhex)
                     Debug.Print("Using Port: " & Str(SrcP))
                 End If
 
@@ -256,7 +256,7 @@ refreshnr:
             Dim blksize As Int32
             Dim retries As Integer
             Dim strIp As String
-            Dim reply As String
+            Dim strhex As String
 
             i = 1
             nr = 1
@@ -351,11 +351,11 @@ refreshnr:
                         Buffer.BlockCopy(memory, (i - 1) * blksize, bytesToSend, 4, blksize)
                     End If
 
-                    reply = Hex(i).PadLeft(4, "0")
+                    strhex = Hex(i).PadLeft(4, "0")
                     bytesToSend(0) = 0
                     bytesToSend(1) = 3
-                    bytesToSend(2) = CByte(Int(("&h" & Mid(reply, 1, 2))))
-                    bytesToSend(3) = CByte(Int(("&h" & Mid(reply, 3, 2))))
+                    bytesToSend(2) = CByte(Int(("&h" & Mid(strhex, 1, 2))))
+                    bytesToSend(3) = CByte(Int(("&h" & Mid(strhex, 3, 2))))
 
 Sendagain:
 
@@ -408,25 +408,25 @@ nextnr:
                 Next i
                 ' An exact multiple of blksize is ended with an empty DATA packet numbered nr + 1.
                 If (bytesToSend.Length) = blksize + 4 Then
-                    reply = Hex(i).PadLeft(4, "0")
+                    strhex = Hex(i).PadLeft(4, "0")
 
                     bytesToSend2(0) = 0
                     bytesToSend2(1) = 3
 
-                    bytesToSend2(2) = CByte(Int(("&h" & Mid(reply, 1, 2))))
-                    bytesToSend2(3) = CByte(Int(("&h" & Mid(reply, 3, 2))))
+                    bytesToSend2(2) = CByte(Int(("&h" & Mid(strhex, 1, 2))))
+                    bytesToSend2(3) = CByte(Int(("&h" & Mid(strhex, 3, 2))))
                     listenerTrace1.SendTo(bytesToSend2, 0, bytesToSend2.Length, SocketFlags.None, dstPoint1)
 
 
-                    Debug.Print("Send ACK " & Str(i) & " - " & reply)
-                    Me.Debug_log("Send ACK " & Str(i) & " - " & reply)
+                    Debug.Print("Send ACK " & Str(i) & " - " & strhex)
+                    Me.Debug_log("Send ACK " & Str(i) & " - " & strhex)
                     Debug.Print("Using Port: " & Str(SrcP))
                     Me.Debug_log("Using Port: " & Str(SrcP))
 
                 Else
-                    reply = Hex(i - 1).PadLeft(4, "0")
-                    Debug.Print("Send ACK " & Str(i - 1) & " - " & reply)
-                    Me.Debug_log("Send ACK " & Str(i - 1) & " - " & reply)
+                    strhex = Hex(i - 1).PadLeft(4, "0")
+                    Debug.Print("Send ACK " & Str(i - 1) & " - " & strhex)
+                    Me.Debug_log("Send ACK " & Str(i - 1) & " - " & strhex)
                     Debug.Print("Using Port: " & Str(SrcP))
                     Me.Debug_log("Using Port: " & Str(SrcP))
                 End If
