@@ -369,7 +369,7 @@ EndMiniInstall:
     Private Sub CmdMaxiInstall_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdMaxiInstall.Click
         Dim x, i As Integer
         Dim startinstall As Date
-        Dim path As String = "a4000000"
+        Dim adres As String = "a4000000"
 
         b_maxiInstall = True
         ' Unlike the mini install, the addresses are always set before the ping here. Clearing
@@ -534,7 +534,7 @@ B_G1:
             TxtStatus3.AppendText(vbTab & vbTab & "Done" & vbNewLine)
         End If
 
-        If Stap(3) And TxtSerial.Text.Contains("CRC32 for " & path & " ...") And b_Connected = True Then
+        If Stap(3) And TxtSerial.Text.Contains("CRC32 for " & adres & " ...") And b_Connected = True Then
             crc = Mid(TxtSerial.Text, InStr(TxtSerial.Text, "==>") + 4, 8).ToUpper
             Debug.Print("CRC: " & crc)
             If crc = CRC32 Then
@@ -560,7 +560,7 @@ B_G1:
 
             ' bootm starts the flasher loaded at a4000000. The wait ends on the prompt or on
             ' either of the flasher's completion messages.
-            Serial_Write("bootm " & path & vbLf)
+            Serial_Write("bootm " & adres & vbLf)
             x = 0
             Do Until Prompt() Or _
                      TxtSerial.Text.Contains("ready with flashing uboot") Or _
