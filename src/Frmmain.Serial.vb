@@ -192,7 +192,7 @@ Partial Public Class Frmmain
         End If
 
     End Sub
-    Private Sub setText(ByVal strData1 As [String])
+    Private Sub setText(ByVal strData1 As String)
         'Writes the input string to the Receive textbox on the main form
         If strData1 = Nothing Or strData1 = "" Then Exit Sub
         ' Called from the receive thread; Invoke re-runs this method on the UI thread, which owns
