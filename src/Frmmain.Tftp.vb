@@ -69,15 +69,7 @@ Partial Public Class Frmmain
 
             ' Hex omits leading zeros, so the result is padded to eight digits to compare with the
             ' uppercase constants in the Check_ functions.
-            If strCRC32.Length = 8 Then
-                Return strCRC32
-            ElseIf strCRC32.Length = 7 Then
-                Return "0" + strCRC32
-            ElseIf strCRC32.Length = 6 Then
-                Return "00" + strCRC32
-            Else
-                Return strCRC32.PadLeft(8, "0")
-            End If
+            Return strCRC32.PadLeft(8, "0")
         Catch ex As Exception
             ' Any open or read error returns "", which matches no expected checksum, so the Check_
             ' functions report failure.
@@ -112,15 +104,7 @@ Partial Public Class Frmmain
             CRC32Result = CRC32Result Xor tableAsUInt32(index)
         Next
         Dim strCRC32 As String = Hex(Not CRC32Result)
-        If strCRC32.Length = 8 Then
-            Return strCRC32
-        ElseIf strCRC32.Length = 7 Then
-            Return "0" + strCRC32
-        ElseIf strCRC32.Length = 6 Then
-            Return "00" + strCRC32
-        Else
-            Return strCRC32.PadLeft(8, "0")
-        End If
+        Return strCRC32.PadLeft(8, "0")
     End Function
     ''' <summary>
     ''' Returns True when the file is missing or its size or CRC-32 differs from the expected
