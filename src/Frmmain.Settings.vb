@@ -153,6 +153,10 @@ Partial Public Class Frmmain
     ''' </summary>
     Private Sub Disconnect()
         B_Serial_open = False
+        ' The box settings read and the boot stop write to the box; after the shut-down below the
+        ' socket is no longer connected, so neither may tick in the waits that follow.
+        Timer2.Enabled = False
+        Timer3.Enabled = False
         If Not B_atc1000 Then
             Serial_Write(vbLf)
         ElseIf client IsNot Nothing Then

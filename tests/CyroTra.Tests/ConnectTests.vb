@@ -157,4 +157,17 @@ Public Class ConnectTests
         Assert.IsFalse(form.CmdStart.Enabled)
     End Sub
 
+    <Test>
+    Public Sub Disconnect_stops_a_read_of_the_box_settings_that_is_due()
+        box = New Box()
+        form = box.Connect()
+        ' As after a fresh connect, the read is due when Reboot's Disconnect shuts the link.
+        form.Timer2.Enabled = True
+        Threading.Thread.Sleep(100)
+        Run(form, "Disconnect")
+        Assert.IsFalse(form.Timer2.Enabled)
+        form.Dispose()
+        form = Nothing
+    End Sub
+
 End Class
